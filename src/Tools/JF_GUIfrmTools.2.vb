@@ -1,7 +1,7 @@
 Option Compare Text
 
 Namespace VALSALOR.Tools
-Public Class JF_GUIfrmTools
+Partial Public Class JF_GUIfrmTools
 
 #Region "Methods"
 

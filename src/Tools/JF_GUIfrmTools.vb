@@ -15,7 +15,7 @@ Namespace VALSALOR.Tools
 ''' Holds the application identity, the per-user registry key that control settings are saved under,
 ''' and access to the Unity container.
 ''' </summary>
-Public Class JF_GUIfrmTools
+Partial Public Class JF_GUIfrmTools
 
     Public Enum ButtonClickedEvent_enum
         No_Button_Clicked = 0
@@ -472,7 +472,7 @@ Public Class JF_GUIfrmTools
     End Property
 
 
-    Private Function GetUnityContainer() As Microsoft.Practices.Unity.IUnityContainer
+    Private Function GetUnityContainer() As Unity.IUnityContainer
         Return ralfw.Unity.ContainerProvider.Get()
     End Function
 

@@ -1,6 +1,6 @@
 Imports VALSALOR.Tools.Persistencer.Contract
 Imports ralfw.Unity
-Imports Microsoft.Practices.Unity
+Imports Unity
 
 Namespace VALSALOR.Tools.Persistencer
 Public Module PersistencerTools
@@ -26,6 +26,8 @@ End Module
 ''' </summary>
 Public MustInherit Class Persistencer(Of t)
 	Implements IPersistencer(Of t)
+
+    Protected _persistenceURI As Uri
 
     Public MustOverride Property PersistenceURI As Uri Implements IPersistencer(Of t).PersistenceURI
 
@@ -122,7 +124,7 @@ Public Class PersistencerFactory(Of t)
             ' schemes in lower case, so registrations need lower-case names such as "reg".
             Return DirectCast(ContainerProvider.Get(), IUnityContainer).Resolve(Of IPersistencer(Of t))(ForThisSaveTarget.Scheme)
 
-        Catch unityex As Microsoft.Practices.Unity.ResolutionFailedException
+        Catch unityex As Unity.ResolutionFailedException
             Throw New NoSuiteablePersistencerForUriSchemeFoundException("Für den Typ [" & GetType(t).Name & "] wurde keine IPersistencer-Klasse in Unity gefunden", unityex)
 
         Catch ex As Exception

@@ -238,9 +238,9 @@ Namespace VALSALOR.Tools.ProcessMonitoring
                     ' With simulation on, nothing is killed, but the result still says Terminated.
                     If Not monitoringSettings.simulateProcessTermination Then
                         If Not monitoringSettings.killChildProcesses Then
-                            processToMonitor.KillAndDisposeProcess()
+                            ProcessExtensions.KillAndDisposeProcess(processToMonitor)
                         Else
-                            processToMonitor.KillProcessTree()
+                            ProcessExtensions.KillProcessTree(processToMonitor)
                         End If
                     End If
 

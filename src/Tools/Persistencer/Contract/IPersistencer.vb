@@ -8,6 +8,7 @@ Namespace VALSALOR.Tools.Persistencer.Contract
     ''' Works on an instance passed in rather than returning a new one.
     ''' </summary>
     Public Interface IPersistencer(Of t)
+        Property PersistenceURI As Uri
         Sub Load(instance As t)
         Sub Save(instance As t)
         Sub Defaults(instance As t)

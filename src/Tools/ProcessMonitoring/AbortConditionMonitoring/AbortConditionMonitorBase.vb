@@ -30,7 +30,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
         ''' Only one polling thread may exist; a second call while it exists only logs a warning.
         ''' Both flags are reset, so a stopped monitor can be started again.
         ''' </summary>
-        Public Sub StartMonitoringAsync()
+        Public Sub StartMonitoringAsync() Implements IAbortConditionMonitor.StartMonitoringAsync
             If monitoringThread Is Nothing Then
                 log.Debug("starting monitoring thread now")
                 AbortConditionTriggered_lp = False
@@ -46,7 +46,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
         ''' Join blocks until the loop sees the stop flag, which it checks after every 10 ms sleep.
         ''' After that, a final not-triggered event is raised.
         ''' </summary>
-        Public Sub StopMonitoring()
+        Public Sub StopMonitoring() Implements IAbortConditionMonitor.StopMonitoring
             If monitoringThread IsNot Nothing Then
                 log.Debug("stopping monitoring thread...")
                 StopMonitoringRequested = True
@@ -90,9 +90,9 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
             Return sb.ToString
         End Function
 
-        Public Event ProcessMonitoringStarted(ByVal monitor As IAbortConditionMonitor, ByVal args As ProcessMonitoringStartedEventArgs) Implements IAbortConditionMonitor.ProcessMonitoringStarted
+        Public Event ProcessMonitoringStarted(ByVal sender As Object, ByVal e As ProcessMonitoringStartedEventArgs) Implements IAbortConditionMonitor.ProcessMonitoringStarted
 
-        Public Event AbortConditionMonitorTriggered(ByVal monitor As IAbortConditionMonitor, ByVal args As AbortConditionMonitorTriggeredEventArgs) Implements IAbortConditionMonitor.AbortConditionMonitorTriggered
+        Public Event AbortConditionMonitorTriggered(ByVal sender As Object, ByVal e As AbortConditionMonitorTriggeredEventArgs) Implements IAbortConditionMonitor.AbortConditionMonitorTriggered
 
         Private ReadOnly AbortConditionTriggeredLock As New ReaderWriterLock
         Private AbortConditionTriggered_lp As Boolean = False
@@ -186,7 +186,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
 
         Private ReadOnly isRunningLock As New ReaderWriterLock
         Private isRunning_lp As Boolean = False
-        Public ReadOnly Property IsRunning As Boolean
+        Public ReadOnly Property IsRunning As Boolean Implements IAbortConditionMonitor.IsRunning
             Get
                 isRunningLock.AcquireReaderLock(10)
                 Dim value = isRunning_lp

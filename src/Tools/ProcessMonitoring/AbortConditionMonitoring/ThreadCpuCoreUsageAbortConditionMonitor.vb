@@ -58,7 +58,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
             End If
         End Sub
 
-        Public Property StopMonitoringRequested As Boolean Implements IAbortConditionMonitor.StopMonitoringRequested
+        Public Property StopMonitoringRequested As Boolean
             Get
                 Return stopMonitoringRequested_lp
             End Get

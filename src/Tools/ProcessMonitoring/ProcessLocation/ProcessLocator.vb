@@ -69,7 +69,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.ProcessLocation
             Do
                 ' Alle Prozesse abklappern, ob wer passt...
                 For Each checkProcess In System.Diagnostics.Process.GetProcesses()
-                    If Not currentProcessNamesAndIds.Contains(checkProcess.GetProcessNameAndId()) Then
+                    If Not currentProcessNamesAndIds.Contains(ProcessExtensions.GetProcessNameAndId(checkProcess)) Then
                         ' Passt zu den gewünschten Process-Regeln?
                         If processSpecification.Matches(checkProcess) Then
                             result_v = checkProcess

@@ -17,7 +17,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.Results
             result.Average = 0
 
             Dim num As Integer = 0
-            For Each val In values
+            For Each val As Double In values
                 num += 1
 
                 If val < result.Min Then

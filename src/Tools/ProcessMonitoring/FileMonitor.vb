@@ -127,6 +127,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring
         FileWaitWatcher.EnableRaisingEvents = False
         RemoveHandler FileWaitWatcher.Created, AddressOf FileCreatedHandler
         FileWaitWatcher.Dispose()
+        FileWaitWatcher = Nothing
         RaiseEvent FileMonitoringEvent(Me, New FileMonitoringEventArgs(Me.File_DPNE, FileMonitoringEventKind.WaitingForFileCanceled))
       End If
 
@@ -137,6 +138,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring
         RemoveHandler FileWatcher.Renamed, AddressOf FileRenamedHandler
         RemoveHandler FileWatcher.Error, AddressOf FileErrorHandler
         FileWatcher.Dispose()
+        FileWatcher = Nothing
         RaiseEvent FileMonitoringEvent(Me, New FileMonitoringEventArgs(Me.File_DPNE, FileMonitoringEventKind.MonitoringStopped))
       End If
 
@@ -144,6 +146,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring
         ForceTailTimer.Enabled = False
         RemoveHandler ForceTailTimer.Elapsed, AddressOf ForceTailTimerElapsedHandler
         ForceTailTimer.Dispose()
+        ForceTailTimer = Nothing
       End If
     End Sub
 

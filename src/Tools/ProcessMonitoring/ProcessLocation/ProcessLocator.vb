@@ -56,7 +56,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.ProcessLocation
             ' Resultvariable
             Dim result_v As Process = Nothing
             ' Prozesse, die bei der Suche ausgeschlossen werden
-            Dim currentProcessNamesAndIds As New List(Of ProcessExtensions.ProcessNameAndId)
+            Dim currentProcessNamesAndIds As IList(Of ProcessExtensions.ProcessNameAndId) = ProcessExtensions.GetProcessNamesAndIds(System.Diagnostics.Process.GetProcesses())
             ' Beginn der Suche melden
             RaiseEvent WaitingForUpcomingProcess(Me, New WaitingForUpcomingProcessEventArgs(waitForProcess))
 

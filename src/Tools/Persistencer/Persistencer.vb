@@ -122,7 +122,9 @@ Public Class PersistencerFactory(Of t)
         Try
             ' Resolves a named registration whose name is the URI scheme. System.Uri reports
             ' schemes in lower case, so registrations need lower-case names such as "reg".
-            Return DirectCast(ContainerProvider.Get(), IUnityContainer).Resolve(Of IPersistencer(Of t))(ForThisSaveTarget.Scheme)
+            Dim persistencer As IPersistencer(Of t) = DirectCast(ContainerProvider.Get(), IUnityContainer).Resolve(Of IPersistencer(Of t))(ForThisSaveTarget.Scheme)
+            persistencer.PersistenceURI = ForThisSaveTarget
+            Return persistencer
 
         Catch unityex As Unity.ResolutionFailedException
             Throw New NoSuiteablePersistencerForUriSchemeFoundException("Für den Typ [" & GetType(t).Name & "] wurde keine IPersistencer-Klasse in Unity gefunden", unityex)

@@ -1041,7 +1041,6 @@ Public Module JF_ToolsFile
             Get
                 Static work As String = ""
 
-                If Not ListOfString_LinesWithOutEmpty_TextLines_processed Then
                     work = ""
                     For line_num As Integer = 0 To ListOfString_LinesWithOutEmpty_TextLines.Count - 1
                         If line_num > 0 Then
@@ -1049,7 +1048,6 @@ Public Module JF_ToolsFile
                         End If
                         work &= ListOfString_LinesWithOutEmpty_TextLines.Item(line_num)
                     Next
-                End If
                 Return work.TrimEnd
             End Get
         End Property
@@ -1101,13 +1099,11 @@ Public Module JF_ToolsFile
         ReadOnly Property ListOfString_LinesWithOutEmptyOrCommentOut_TextString() As String
             Get
                 Static work As String = ""
-                If Not ListOfString_LinesWithOutEmptyOrCommentOut_TextLines_processed Then
                     work = ""
                     For line_num As Integer = 0 To ListOfString_LinesWithOutEmptyOrCommentOut_TextLines.Count - 1
                         If line_num > 0 Then work &= vbNewLine
                         work &= ListOfString_LinesWithOutEmptyOrCommentOut_TextLines.Item(line_num)
                     Next
-                End If
                 Return work.TrimEnd
             End Get
         End Property
@@ -1157,13 +1153,11 @@ Public Module JF_ToolsFile
         ReadOnly Property ListOfString_LinesWithOutEmptyOrCommentOutWithOutExtendetCommentOutText_TextString() As String
             Get
                 Static work As String = ""
-                If Not ListOfString_LinesWithOutEmptyOrCommentOutWithOutExtendetCommentOutText_TextLines_processed Then
                     work = ""
                     For line_num As Integer = 0 To ListOfString_LinesWithOutEmptyOrCommentOutWithOutExtendetCommentOutText_TextLines.Count - 1
                         If line_num > 0 Then work &= vbNewLine
                         work &= ListOfString_LinesWithOutEmptyOrCommentOutWithOutExtendetCommentOutText_TextLines.Item(line_num)
                     Next
-                End If
                 Return work.TrimEnd
             End Get
         End Property

@@ -132,8 +132,8 @@ Public Class UtilityTests
         Assert.False(IO.File.GetAttributes(f1).HasFlag(FileAttributes.ReadOnly))
 
         Using locked = IO.File.Open(f1, FileMode.Open, FileAccess.Read, FileShare.None)
-            Dim ex = Assert.Throws(Of Exception)(Function() JF_ToolsFile.FileStreamGet(Path.Combine(dir, "missing.txt"), timeout_p:=TimeSpan.FromMilliseconds(50)))
-            Assert.Equal("Timeout while open file '" & Path.Combine(dir, "missing.txt") & "'.", ex.Message)
+            Dim ex = Assert.Throws(Of Exception)(Function() JF_ToolsFile.FileStreamGet(f1, timeout_p:=TimeSpan.FromMilliseconds(50)))
+            Assert.Equal("Timeout while open file '" & f1 & "'.", ex.Message)
         End Using
         Dim holder = IO.File.Open(f1, FileMode.Open, FileAccess.Read, FileShare.None)
         Dim release As New Threading.Timer(Sub() holder.Dispose(), Nothing, 150, Threading.Timeout.Infinite)

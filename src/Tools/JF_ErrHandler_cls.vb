@@ -15,7 +15,7 @@ Namespace VALSALOR.Tools
         Public Shared Function MyAppl_ExToStr(errEnum As Appl_ErrMsg_Enum, ex As Exception, exMsg As String) As String
             Dim exText As String = ""
             If ex IsNot Nothing Then exText = " Ex:[" & ex.Message & "]"
-            Return "Err:[" & errEnum.ToString & "] " & exMsg & exText
+            Return MyAppl_ErrToStr(errEnum, exMsg) & exText
         End Function
 
     End Class

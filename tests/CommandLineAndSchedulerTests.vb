@@ -103,12 +103,35 @@ Public Class CommandLineAndSchedulerTests
     End Sub
 
     <Fact>
+    Public Sub J16_DashedDatesAndValuesEndingAtTheNextSemicolon()
+        Const Day = "[TS=08:00-17:00;DA=2026-12-16]"
+        Assert.True(New TimeScheduler_cls("d").ScheduleString_Valid_by_Time(Wednesday, Day, TimeSpan.Zero, 4, 30))
+        Assert.False(New TimeScheduler_cls("d").ScheduleString_Valid_by_Time(Wednesday.AddDays(1), Day, TimeSpan.Zero, 4, 30))
+        Const Range = "[TS=08:00-17:00;DA=2026-12-01-2026-12-16]"
+        Assert.True(New TimeScheduler_cls("d").ScheduleString_Valid_by_Time(#12/1/2026 10:00:00 AM#, Range, TimeSpan.Zero, 4, 30))
+        Assert.True(New TimeScheduler_cls("d").ScheduleString_Valid_by_Time(Wednesday, Range, TimeSpan.Zero, 4, 30))
+        Assert.False(New TimeScheduler_cls("d").ScheduleString_Valid_by_Time(Wednesday.AddDays(1), Range, TimeSpan.Zero, 4, 30))
+
+        Dim first As New TimeScheduler_cls("f")
+        Assert.True(first.ScheduleString_Valid_by_Time(#12/16/2026 10:05:00 AM#, #12/16/2026 9:55:00 AM#, "[JOBSMAX=3;REDO=600;TS=08:00-17:00]", TimeSpan.Zero, 4, 30))
+        Assert.Equal(3, first.JobClientControl_Obj.JobExecuteMax)
+        Assert.Equal(600, first.JobClientControl_Obj.RedoIntervall)
+
+        ' The first window ends at the next segment's TP, whatever follows it there.
+        Assert.True(New TimeScheduler_cls("tp").ScheduleString_Valid_by_Time(Date.Today.AddMinutes(620), "[TP=10:00] [TP=10:30;JOBSMAX=2]", TimeSpan.Zero, 4, 30))
+    End Sub
+
+    <Fact>
     Public Sub J17_EndOfScheduleAndReferenceChecks()
         Dim s As New TimeScheduler_cls("end")
         Const Schedule = "[TS=08:00-17:00;DA=2026/12/01-2026/12/16]"
         s.ScheduleString_Valid_by_Time(#12/16/2026 4:59:00 PM#, Schedule, TimeSpan.Zero, 4, 30)
         Assert.False(s.ScheduleString_is_AtEndOfTime())
         s.ScheduleString_Valid_by_Time(#12/16/2026 5:00:00 PM#, Schedule, TimeSpan.Zero, 4, 30)
+        Assert.True(s.ScheduleString_is_AtEndOfTime())
+        s.ScheduleString_Valid_by_Time(#12/16/2026 4:59:00 PM#, Schedule.Replace("/", "-"), TimeSpan.Zero, 4, 30)
+        Assert.False(s.ScheduleString_is_AtEndOfTime())
+        s.ScheduleString_Valid_by_Time(#12/17/2026 8:00:00 AM#, Schedule.Replace("/", "-"), TimeSpan.Zero, 4, 30)
         Assert.True(s.ScheduleString_is_AtEndOfTime())
 
         Dim left As Date = #12/16/2026 10:00:00 AM#

@@ -78,6 +78,13 @@ Public Class ProcessMonitoringTests
     End Sub
 
     <Fact>
+    Public Sub J02_AnExitedProcessGivesTheEmptyNameAndId()
+        Dim p = Child("true", "")
+        p.WaitForExit()
+        Assert.Equal(New ProcessExtensions.ProcessNameAndId, ProcessExtensions.GetProcessNameAndId(p))
+    End Sub
+
+    <Fact>
     Public Sub J03_RuntimeLimitKillsOrSimulates()
         Dim p = Child("sleep", "30")
         Dim settings = ById(p)
@@ -119,7 +126,7 @@ Public Class ProcessMonitoringTests
             End With
             Dim result = New ProcessMonitor().Run(settings)
             Assert.Equal(ProcessEndType.Terminated, result.EndType)
-            Assert.StartsWith("process memory usage was lower then 100000", result.TerminateReason)
+            Assert.StartsWith("process memory usage was lower then 100000MB for more then ", result.TerminateReason)
         Finally
             KillQuietly(p)
         End Try
@@ -186,6 +193,31 @@ Public Class ProcessMonitoringTests
         Assert.True(Triggers(high))
         Assert.StartsWith("process cpu usage was higher then 50%", high.AbortReason)
         Assert.Equal("none", Cpu(CpuUsageAbsoluteAbortConditionMonitor.MeasureMode.higherThen, 95, Function() 90).AbortReason)
+    End Sub
+
+    <Fact>
+    Public Sub J05_CpuRuleWithUnsetCoresWatchesTheOwnProcess()
+        Dim busy = True
+        Dim burner As New Threading.Thread(Sub()
+                                               While Threading.Volatile.Read(busy)
+                                               End While
+                                           End Sub)
+        burner.Start()
+        Try
+            Dim settings = ById(Process.GetCurrentProcess())
+            settings.simulateProcessTermination = True
+            With settings.TerminationTriggerRules.CpuUsage.HighPercent
+                .units = 100 \ Environment.ProcessorCount \ 3
+                .timespan = TimeSpan.FromMilliseconds(500)
+                .averagingTimespan = TimeSpan.FromMilliseconds(300)
+            End With
+            Dim result = New ProcessMonitor().Run(settings)
+            Assert.Equal(ProcessEndType.Terminated, result.EndType)
+            Assert.StartsWith("process cpu usage was higher then ", result.TerminateReason)
+        Finally
+            busy = False
+            burner.Join()
+        End Try
     End Sub
 
     <Fact>

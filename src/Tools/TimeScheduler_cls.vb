@@ -114,7 +114,7 @@ Public Class TimeScheduler_cls
                                     DateTime_Time_Max = TimeGetMax(DateTime_Time_Max, JF_Tools.CTypeTryDefault(Of Date)(Value_Trim, #1/1/1900#))
 
                                 Case "DA"
-                                    Dim TimePeriodDate_DA_strArray_Value As String() = Value_Trim.Split(New String() {"-"}, StringSplitOptions.RemoveEmptyEntries)
+                                    Dim TimePeriodDate_DA_strArray_Value As String() = DateValueSplit(Value_Trim)
                                     Select Case TimePeriodDate_DA_strArray_Value.Length
                                         Case 1
                                             DateTime_Date_Max = DateTimeGetMax(DateTime_Date_Max, JF_Tools.CTypeTryDefault(Of Date)(Value_Trim, #1/1/1900#))
@@ -146,6 +146,20 @@ Public Class TimeScheduler_cls
     End Function
 
     Public DateTimeCompare_p As Date = #1/1/1900#
+    ''' <summary>
+    ''' One date, or two dates joined by "-", each of which may hold "-" itself (2011-10-14-2011-11-07).
+    ''' </summary>
+    Private Function DateValueSplit(ByVal Value_p As String) As String()
+        If JF_Tools.CTypeTryDefault(Of Date)(Value_p, #1/1/1900#) <> #1/1/1900# Then Return New String() {Value_p}
+        Dim Pos_i As Integer = Value_p.IndexOf("-")
+        While Pos_i > 0
+            If JF_Tools.CTypeTryDefault(Of Date)(Value_p.Substring(0, Pos_i), #1/1/1900#) <> #1/1/1900# And JF_Tools.CTypeTryDefault(Of Date)(Value_p.Substring(Pos_i + 1), #1/1/1900#) <> #1/1/1900# Then
+                Return New String() {Value_p.Substring(0, Pos_i), Value_p.Substring(Pos_i + 1)}
+            End If
+            Pos_i = Value_p.IndexOf("-", Pos_i + 1)
+        End While
+        Return Value_p.Split(New String() {"-"}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
     Private Function DateTimeGetMax(ByVal DateTimeMaxCurr As Date, ByVal DateTimeNew As Date) As Date
         If (DateTimeNew <> #1/1/1900#) And (DateTimeNew > DateTimeMaxCurr) Then
             Return DateTimeNew
@@ -294,13 +308,13 @@ Public Class TimeScheduler_cls
                 ' Work with direkt main-process-loop variables 
                 ' ****************************************************************
                 If Me.TimeScheduleSegmentLastAnalysed.Contains("JOBSMAX=") Then
-                    ' JOBSMAX and REDO are read from the whole segment before the token loop, so
-                    ' their position in the segment does not matter. An unparsable JOBSMAX gives
+                    ' JOBSMAX and REDO are read from the whole segment before the token loop, up to
+                    ' the next ";", so their position in the segment does not matter. An unparsable JOBSMAX gives
                     ' 1; an unparsable REDO gives 0, which turns repetition off.
-                    JobClientControl_Obj.JobExecuteMax = JF_Tools.CTypeTryDefault(Of Integer)(JF_ToolsString.StringFindNextWordBetweenWord(TimeScheduleSegmentLastAnalysed, "JOBSMAX=", "", 1, 0, ""), 1)
+                    JobClientControl_Obj.JobExecuteMax = JF_Tools.CTypeTryDefault(Of Integer)(JF_ToolsString.StringFindNextWordBetweenWord(TimeScheduleSegmentLastAnalysed, "JOBSMAX=", ";", 1, 0, ""), 1)
                 End If
                 If Me.TimeScheduleSegmentLastAnalysed.Contains("REDO=") Then
-                    JobClientControl_Obj.RedoIntervall = JF_Tools.CTypeTryDefault(Of Integer)(JF_ToolsString.StringFindNextWordBetweenWord(TimeScheduleSegmentLastAnalysed, "REDO=", "", 1, 0, ""), 0)
+                    JobClientControl_Obj.RedoIntervall = JF_Tools.CTypeTryDefault(Of Integer)(JF_ToolsString.StringFindNextWordBetweenWord(TimeScheduleSegmentLastAnalysed, "REDO=", ";", 1, 0, ""), 0)
                 End If
                 ' ****************************************************************
                 Dim TimeSchedule_Trim_ToUpper_strArray() As String = Me.TimeScheduleSegmentLastAnalysed.Trim().Split(New String() {";", " "}, StringSplitOptions.RemoveEmptyEntries)
@@ -424,7 +438,7 @@ Public Class TimeScheduler_cls
                                         If TimeScheduleSegmentNext.Contains("TP=") Then
                                             ' The end point is the TP= value of the next segment,
                                             ' whatever other tokens that segment holds.
-                                            TimePointOfShedulerDef_Test_DateTime = JF_Tools.CTypeTryDefault(Of Date)(JF_ToolsString.StringFindNextWordBetweenWord(Me.TimeScheduleSegmentNext.Trim(), "TP=", " ", 1, 0, ""), #1/1/1900#)
+                                            TimePointOfShedulerDef_Test_DateTime = JF_Tools.CTypeTryDefault(Of Date)(JF_ToolsString.StringFindNextWordBetweenWord(Me.TimeScheduleSegmentNext.Trim(), "TP=", " ", 1, 0, "").Split(";"c)(0), #1/1/1900#)
                                             If TimePointOfShedulerDef_Test_DateTime.Year <= 1 Then ' ermittelten Datumzeitwert mit ergänzten aktuellen Datum setzen (nur wenn Jahr<=1 
                                                 TimePointOfShedulerDef_Test_DateTime = Now.Date.AddTicks(TimePointOfShedulerDef_Test_DateTime.TimeOfDay.Ticks())
                                             End If
@@ -467,7 +481,7 @@ Public Class TimeScheduler_cls
 
                                 Case "DA"
                                     Me.ResultDateOk = False
-                                    Dim TimePeriodDate_DA_strArray As String() = Value_Trim.Split(New String() {"-"}, StringSplitOptions.RemoveEmptyEntries)
+                                    Dim TimePeriodDate_DA_strArray As String() = DateValueSplit(Value_Trim)
                                     Select Case TimePeriodDate_DA_strArray.Length
                                         Case 1
                                             ResultDatumsDay1 = JF_Tools.CTypeTryDefault(Of Date)(Value_Trim, #1/1/1900#)

@@ -88,10 +88,14 @@ Namespace VALSALOR.Tools.ProcessMonitoring
     ''' Returns an empty struct if an error occurs.</returns>
     Public Shared Function GetProcessNameAndId(ByVal process As Process) As ProcessNameAndId
       If process IsNot Nothing Then
-        Dim procNameAndId As New ProcessNameAndId With {
-            .Id = process.Id,
-            .Name = process.ProcessName}
-        Return procNameAndId
+        Try
+          Dim procNameAndId As New ProcessNameAndId With {
+              .Id = process.Id,
+              .Name = process.ProcessName}
+          Return procNameAndId
+        Catch ex As Exception
+          ' The process has exited or cannot be read: the empty struct below.
+        End Try
       End If
 
       ' Nothing for a structure is Id 0 with Name Nothing. That is not equal to Empty, whose Name

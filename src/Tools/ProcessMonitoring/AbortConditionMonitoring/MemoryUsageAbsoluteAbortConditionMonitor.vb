@@ -87,11 +87,11 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
         Protected Overrides Function GetAbortReason() As String
             Select Case measureMode_lp
                 Case MeasureMode.lowerThen
-                    Return String.Format("process memory usage was lower then {0}% for more then {1} seconds", usageMb_lp, GetAbortConditionTrueTimespan.TotalSeconds)
+                    Return String.Format("process memory usage was lower then {0}MB for more then {1} seconds", usageMb_lp, GetAbortConditionTrueTimespan.TotalSeconds)
                 Case MeasureMode.higherThen
-                    Return String.Format("process memory usage was higher then {0}% for more then {1} seconds", usageMb_lp, GetAbortConditionTrueTimespan.TotalSeconds)
+                    Return String.Format("process memory usage was higher then {0}MB for more then {1} seconds", usageMb_lp, GetAbortConditionTrueTimespan.TotalSeconds)
                 Case MeasureMode.percentWindow
-                    Return String.Format("process memory usage was within a static percentage window of +/- {0}% for more then {1} seconds", usageMb_lp, GetAbortConditionTrueTimespan.TotalSeconds)
+                    Return String.Format("process memory usage was within a static percentage window of +/- {0}MB for more then {1} seconds", usageMb_lp, GetAbortConditionTrueTimespan.TotalSeconds)
                 Case Else
                     Return "unknown memoryUsage compare mode"
             End Select

@@ -132,9 +132,9 @@ Namespace VALSALOR.Tools.ProcessMonitoring.Configuration
 	End Class
 	Public Class CpuUsage
 		''' <summary>
-		''' Starts at 0, because the clamping below runs only when the setter is called.
+		''' Starts at all cores, as the setter makes of 0.
 		''' </summary>
-		Private Cores_lp As Integer
+		Private Cores_lp As Integer = Environment.ProcessorCount
 		Public Property Cores() As Integer
 			Get
 				Return Cores_lp

@@ -206,6 +206,7 @@ Public Class ProcessMonitoringTests
         Try
             Dim settings = ById(Process.GetCurrentProcess())
             settings.simulateProcessTermination = True
+            settings.TerminationTriggerRules.runtimeLimit = TimeSpan.FromSeconds(10)
             With settings.TerminationTriggerRules.CpuUsage.HighPercent
                 .units = 100 \ Environment.ProcessorCount \ 3
                 .timespan = TimeSpan.FromMilliseconds(500)

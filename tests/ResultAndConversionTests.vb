@@ -22,8 +22,10 @@ Public Class ResultAndConversionTests
         Assert.True(exr.ExUp)
         Assert.Contains("boom", exr.ResultMsgEvaluate)
 
+        err.ResultHasWarning = True
         Dim copy = err.Copy()
         Assert.Equal(err.ResultMsgEvaluate, copy.ResultMsgEvaluate)
+        Assert.True(copy.ResultHasWarning)
         Assert.Contains("fnf:x.txt", err.ToString)
     End Sub
 

@@ -24,6 +24,7 @@ Public Class UtilityTests
         Assert.Equal("a b", back.Name)
         Assert.Equal(3, back.Count)
         Assert.Contains("<Name>a b</Name>", ser.toStringConvert(back))
+        Assert.Contains("<Name>Müller</Name>", ser.toStringConvert(New Item With {.Name = "Müller"}))
 
         IO.File.WriteAllText(file1, IO.File.ReadAllText(file1).Replace("a b", "a&#x1;b"))
         Assert.Equal("a b", ser.ReadFromXML_DPNE(Of Item)(file1).Name)
@@ -66,6 +67,11 @@ Public Class UtilityTests
         Assert.Equal("""x y.txt""", JF_ToolsString.StringParamParseValue("-p1 ""x y.txt""", "-p1", "none", True))
         Assert.Equal("z", JF_ToolsString.StringParamParseValue("-p2=z -p3", "-p2=", "none"))
         Assert.Equal("none", JF_ToolsString.StringParamParseValue("-p2 z", "-p9", "none"))
+        Assert.Equal("z", JF_ToolsString.StringParamParseValue("-p1 ""x y.txt"" -p2 z", "-p2", "none"))
+        Assert.Equal(3, JF_ToolsString.DoubleGetNachKommaStellen(3.125))
+        Assert.Equal(0, JF_ToolsString.DoubleGetNachKommaStellen(7.0))
+        Assert.True(JF_ToolsString.StringTestifStringIsLongNumber("12"))
+        Assert.False(JF_ToolsString.StringTestifStringIsLongNumber("12a"))
         Assert.Equal("b;c", JF_ToolsString.StringTrimOnWordL("a;b;c", ";"))
         Assert.Equal("a;b", JF_ToolsString.StringTrimOnWordR("a;b;c", ";"))
         Assert.Equal("dflt", JF_ToolsString.StringTrimOnWordR("abc", ";", "dflt"))
@@ -110,12 +116,13 @@ Public Class UtilityTests
         Assert.Equal("1112311405", JF_ToolsFile.DateTimeCompact(t))
         Assert.Equal("/data/logs/app_2011-12-31_14-05.log", JF_ToolsFile.ParsePath_NExtendWithDateAndTime(p, t))
         Assert.Equal("C__a_b.txt", JF_ToolsFile.FileNameRemoveForbiddenChars("C:\a b.txt"))
+        Assert.Equal("20.06.12 22:30", JF_ToolsFile.DateTimeFormat(#6/20/2012 10:30:00 PM#, JF_ToolsFile.DateTimeFormat2_enum.DDMMYYHM))
 
         Dim dir = TempDir()
         Dim sub1 = Path.Combine(dir, "sub")
         Assert.True(JF_ToolsFile.DirCreate(sub1).ReturnBol)
         Dim f1 = Path.Combine(sub1, "run01.log")
-        Assert.True(JF_ToolsFile.StringListWriteToFile(New List(Of String) From {"a", "b"}, f1, False, Encoding.UTF8).ResultIsEverythingOk)
+        Assert.True(JF_ToolsFile.StringListWriteToFile(New List(Of String) From {"a", "b"}, f1, False, Encoding.UTF8).ReturnBol)
         Assert.Equal({"a", "b"}, IO.File.ReadAllLines(f1))
         IO.File.WriteAllText(Path.Combine(sub1, "run07.log"), "")
         Assert.Equal(f1, JF_ToolsFile.FileFindFirstFileInSubDir(dir, "run01.*"))
@@ -214,6 +221,11 @@ Public Class UtilityTests
         Assert.Equal("(col='' or col IS Null)", sql.ToString)
         JF_ToolsSql.Filter_AddFilter_GenericSql(sql, "n", "=", "O'Neil")
         Assert.Equal("(col='' or col IS Null) AND n = 'O''Neil'", sql.ToString)
+        sql.Clear()
+        JF_ToolsSql.Filter_AddFilter_GenericSql(sql, "col", "IN", "O'Br*,Meier")
+        Assert.Equal("(col IN ('Meier') OR col LIKE 'O''Br%')", sql.ToString)
+        Assert.Equal("(col IN ('Meier') OR col LIKE 'Mü%')", JF_ToolsSql.Filter_AddFilter_GenericSqlGen("col", "IN", "Meier, Mü*").ToString)
+        Assert.Equal("col IN ('Meier', '')", JF_ToolsSql.Filter_AddFilter_GenericSqlGen("col", "IN", "Meier, ''").ToString)
 
         Assert.Equal("Data Source=srv;Initial Catalog=db;User ID=u;Password=p;Connection Timeout=30;Persist Security Info=True;",
                      JF_ToolsSql.SqlServerDBConnectionStringGetFromTemplate("srv", "db", "u", "p", "30"))
@@ -236,6 +248,11 @@ Public Class UtilityTests
         Assert.True(tns.TnsItemCopy("OTHER", target))
         Assert.Equal("(DESCRIPTION=(ADDRESS=(HOST=db2)))", target.TnsConnection)
         Assert.False(tns.TnsItemCopy("nope", target))
+
+        Dim second = Path.Combine(TempDir(), "tnsnames.ora")
+        IO.File.WriteAllLines(second, {"THIRD =", "  (DESCRIPTION = (ADDRESS = (HOST = db3)))"})
+        tns.tnsNames_Ora_DPNE = second
+        Assert.Equal({"THIRD"}, tns.TnsItems.Select(Function(i) i.TnsName))
     End Sub
 
     <Fact>

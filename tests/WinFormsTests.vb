@@ -78,6 +78,15 @@ Public Class WinFormsTests
                                         End Function, answer)
         Assert.Contains("Hilfedatei [" & Path.Combine(root, "Missing.PDF") & "] nicht gefunden.", seen)
         Assert.Equal(2, presenter.Shown.Count)
+
+        Dim components As New Container
+        components.Add(provider)
+        Dim disposedRaised = False
+        AddHandler provider.Disposed, Sub(s, e) disposedRaised = True
+        form.Dispose()
+        provider.Dispose()
+        Assert.True(disposedRaised)
+        Assert.Equal(0, components.Components.Count)
     End Sub
 
     <Fact>

@@ -248,6 +248,7 @@ Public Class PdfHelpProvider
 				RemoveHandler control.HelpRequested, AddressOf Me.ControlHelpRequestedHandler
 			Next
 		End If
+		MyBase.Dispose(disposing)
 	End Sub
 End Class
 #End Region

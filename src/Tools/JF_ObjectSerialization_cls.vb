@@ -190,7 +190,7 @@ Public Class JF_ObjectSerialization_cls
 		Dim x As New System.Xml.Serialization.XmlSerializer(ObjectToSerialize.GetType)
 
 		Dim im As New IO.MemoryStream
-		x.Serialize(im, ObjectToSerialize)
+		x.Serialize(New IO.StreamWriter(im, encoding), ObjectToSerialize)
 
 		Dim sr As New IO.StreamReader(im, encoding)
 

@@ -59,6 +59,7 @@ Public Class JF_Return_cls
             .ResultBol = ResultBol
             .ResultMsg = ResultMsg ' eventueller Zusatz Text
             .ReturnBol = ReturnBol
+            .ResultHasWarning = ResultHasWarning
             ' The row is shared with the source, not duplicated.
             .ReturnDataRow = ReturnDataRow
             If Not ReturnDataSet Is Nothing Then

@@ -269,7 +269,7 @@ Public Module JF_ToolsSql
                 Dim SQL_LikesTemp As New System.Text.StringBuilder
                 For Each Word As String In words
 
-                    Dim sql_result = Sql_WildcardConvert_fromWindowsToSql_ext(Word)
+                    Dim sql_result = Sql_WildcardConvert_fromWindowsToSql_ext(Word.Trim)
 
                     If sql_result.ContainsWildcards Then
                         If SQL_LikesTemp.Length > 0 Then SQL_LikesTemp.Append(" OR ")
@@ -386,7 +386,7 @@ Public Module JF_ToolsSql
         Dim SQL_Onefilter As New System.Text.StringBuilder
         Dim SQL_Incl As New System.Text.StringBuilder, SQLexcl As New System.Text.StringBuilder
         If WhereSelect_Values_p Is Nothing Then WhereSelect_Values_p = String.Empty
-        WhereSelect_Values_p = Sql_SelectValueFormat(WhereSelect_Values_p).Replace(vbCrLf, ";").Replace(vbTab, "")
+        WhereSelect_Values_p = WhereSelect_Values_p.Replace(vbCrLf, ";").Replace(vbTab, "")
         Dim words As String() = StringSplitAtNotSeparator(WhereSelect_Values_p)
 
         Dim sIncl, sExcl As String

@@ -84,7 +84,9 @@ Namespace VALSALOR.Tools
 
     Public Function DoubleGetNachKommaStellen(ByVal doub_p As Double) As Integer
       'Returns: Anz. Stellen die nach dem Komma stehen.
-      Return (Len(Format(doub_p, "")) - Len(Format(doub_p, ".")))
+      Dim DoubleText As String = Format(doub_p, "")
+      Dim CommaPos As Integer = InStr(DoubleText, Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator)
+      Return If(CommaPos = 0, 0, Len(DoubleText) - CommaPos)
     End Function
     ''' <summary>
     ''' Unknown variables stay in the text unchanged.
@@ -216,9 +218,8 @@ Namespace VALSALOR.Tools
       If POfParam.Trim.StartsWith(ControlChars.Quote) Then SignensLR_p = ControlChars.Quote
       If POfParam.Trim.StartsWith("'") Then SignensLR_p = "'"c
       If SignensLR_p = " "c Then
-        ' The rest is not trimmed here, so for "-p2 z" the first piece is "" and
-        ' ValueIfResultIsEmpty is returned; "-p2=z" gives "=z".
-        strValue = POfParam.Split(CChar(" "))(0)
+        ' The blanks before the value are skipped, so "-p2 z" gives "z"; "-p2=z" gives "=z".
+        strValue = POfParam.TrimStart().Split(CChar(" "))(0)
       Else
         strValue = StringFindNextWordBetweenChar(POfParam, SignensLR_p, SignensLR_p)
       End If
@@ -623,7 +624,7 @@ Namespace VALSALOR.Tools
       StringSubStringsInStringCound = Rueck
     End Function
 
-    Public Function StringTestifStringIsLongNumber(ByVal instrTest As VariantType) As Boolean
+    Public Function StringTestifStringIsLongNumber(ByVal instrTest As String) As Boolean
       'return: true or false, if number
       Return IsNumeric(instrTest)
     End Function

@@ -695,11 +695,11 @@ Public Module JF_ToolsFile
                 ' AM/PM designator, so the output can vary by culture.
                 res = String.Format("{0:dd.MM.yy}", DateTime_p)
             Case DateTimeFormat2_enum.DDMMYYH
-                res = String.Format("{0:dd.MM.yy hh}", DateTime_p)
+                res = String.Format("{0:dd.MM.yy HH}", DateTime_p)
             Case DateTimeFormat2_enum.DDMMYYHM
-                res = String.Format("{0:dd.MM.yy hh:mm}", DateTime_p)
+                res = String.Format("{0:dd.MM.yy HH:mm}", DateTime_p)
             Case DateTimeFormat2_enum.DDMMYYHMS
-                res = String.Format("{0:dd.MM.yy hh:mm:ss}", DateTime_p)
+                res = String.Format("{0:dd.MM.yy HH:mm:ss}", DateTime_p)
             Case DateTimeFormat2_enum.DDMMYYHMSMS
                 res = String.Format("{0:dd.MM.yy hh:mm:ss.fff tt}", DateTime_p)
             ' An undefined enum value falls back to the date-only form.
@@ -794,6 +794,7 @@ Public Module JF_ToolsFile
             TextInsert.TrimEnd(vbNewLine.ToCharArray)
             ' append False replaces the whole file.
             My.Computer.FileSystem.WriteAllText(File_DPNE, TextInsert, append, encoding_p)
+            res.ReturnBol = True
         Catch ex As Exception
             res.ReturnBol = False
             res.Ex = ex
@@ -1491,7 +1492,7 @@ Public Module JF_ToolsFile
         ''' <remarks></remarks>
         DDMMYY = 1
         ''' <summary>
-        ''' Format: dd.MM.yy hh<br/>
+        ''' Format: dd.MM.yy HH<br/>
         ''' sample:02.02.16 15
         ''' </summary>
         ''' <remarks></remarks>

@@ -160,6 +160,7 @@ Public Class TnsNamesOra_cls
         Dim SearchNameLine As Boolean = True
         Dim SearchTnsDataLine As Boolean = False
         Dim CountTnsItem As Integer = -1
+        TnsItems.Clear()
         tnsNames_Ora_JF_FileProcessing_Obj.FileReadAllText()
         With tnsNames_Ora_JF_FileProcessing_Obj
             For Each TnsLine In .ListOfString_LinesWithOutEmpty_TextLines

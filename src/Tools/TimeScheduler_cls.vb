@@ -150,10 +150,11 @@ Public Class TimeScheduler_cls
     ''' One date, or two dates joined by "-", each of which may hold "-" itself (2011-10-14-2011-11-07).
     ''' </summary>
     Private Function DateValueSplit(ByVal Value_p As String) As String()
-        If JF_Tools.CTypeTryDefault(Of Date)(Value_p, #1/1/1900#) <> #1/1/1900# Then Return New String() {Value_p}
+        Dim Date_i As Date
+        If JF_Tools.CTypeTry(Of Date)(Value_p, Date_i) Then Return New String() {Value_p}
         Dim Pos_i As Integer = Value_p.IndexOf("-")
         While Pos_i > 0
-            If JF_Tools.CTypeTryDefault(Of Date)(Value_p.Substring(0, Pos_i), #1/1/1900#) <> #1/1/1900# And JF_Tools.CTypeTryDefault(Of Date)(Value_p.Substring(Pos_i + 1), #1/1/1900#) <> #1/1/1900# Then
+            If JF_Tools.CTypeTry(Of Date)(Value_p.Substring(0, Pos_i), Date_i) And JF_Tools.CTypeTry(Of Date)(Value_p.Substring(Pos_i + 1), Date_i) Then
                 Return New String() {Value_p.Substring(0, Pos_i), Value_p.Substring(Pos_i + 1)}
             End If
             Pos_i = Value_p.IndexOf("-", Pos_i + 1)
@@ -309,8 +310,8 @@ Public Class TimeScheduler_cls
                 ' ****************************************************************
                 If Me.TimeScheduleSegmentLastAnalysed.Contains("JOBSMAX=") Then
                     ' JOBSMAX and REDO are read from the whole segment before the token loop, up to
-                    ' the next ";", so their position in the segment does not matter. An unparsable JOBSMAX gives
-                    ' 1; an unparsable REDO gives 0, which turns repetition off.
+                    ' the next ";", so their position in the segment does not matter. An unparsable
+                    ' JOBSMAX gives 1; an unparsable REDO gives 0, which turns repetition off.
                     JobClientControl_Obj.JobExecuteMax = JF_Tools.CTypeTryDefault(Of Integer)(JF_ToolsString.StringFindNextWordBetweenWord(TimeScheduleSegmentLastAnalysed, "JOBSMAX=", ";", 1, 0, ""), 1)
                 End If
                 If Me.TimeScheduleSegmentLastAnalysed.Contains("REDO=") Then

@@ -99,6 +99,7 @@ Public Class ProcessMonitoringTests
         Assert.Equal(ProcessEndType.Terminated, result.EndType)
         Assert.Matches("^runtime limit of \d+ seconds reached$", result.TerminateReason)
         Assert.True(p.WaitForExit(5000))
+        ProcessExtensions.KillProcessTree(p)
         Assert.True(killing.IncludingChildProcesses)
         Assert.False(killing.SimulateKilling)
 
@@ -238,6 +239,14 @@ Public Class ProcessMonitoringTests
                                                                                            End Function)
         Assert.True(Triggers(shifted))
         Assert.StartsWith("process cpu usage was within a static percentage window of +/- 5%", shifted.AbortReason)
+
+        ' Started again while the condition still holds, the monitor counts its time span anew.
+        Using restarted = New CpuUsageAbsoluteAbortConditionMonitor(New ChosenState With {.Cpu = Function() 2}, CpuUsageAbsoluteAbortConditionMonitor.MeasureMode.lowerThen, 10, TimeSpan.FromMilliseconds(500), TimeSpan.FromMilliseconds(10))
+            Assert.True(Triggers(restarted))
+            restarted.StartMonitoringAsync()
+            Threading.Thread.Sleep(200)
+            Assert.False(restarted.AbortConditionTriggered)
+        End Using
     End Sub
 
     <Fact>
@@ -297,6 +306,28 @@ Public Class ProcessMonitoringTests
     End Sub
 
     <Fact>
+    Public Sub J09_FileContentRuleSearchesTheRewrittenTextAndCanBeStartedAgain()
+        Dim dir = TempDir()
+        File.WriteAllText(Path.Combine(dir, "a.log"), "line FA")
+        Using monitor As New FileContentAbortConditionMonitor(New DirectoryInfo(dir), "*.log", True, {"FATAL"})
+            monitor.StartMonitoringAsync()
+            Threading.Thread.Sleep(300)
+            File.WriteAllText(Path.Combine(dir, "a.log"), "TAL")
+            Threading.Thread.Sleep(1500)
+            Assert.False(monitor.AbortConditionTriggered)
+
+            monitor.StopMonitoring()
+            File.WriteAllText(Path.Combine(dir, "b.log"), "FATAL")
+            monitor.StartMonitoringAsync()
+            Dim until = DateTime.Now.AddSeconds(3)
+            While DateTime.Now < until AndAlso Not monitor.AbortConditionTriggered
+                Threading.Thread.Sleep(10)
+            End While
+            Assert.True(monitor.AbortConditionTriggered)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J10_CallerCancelsOrKills()
         Dim p = Child("sleep", "30")
         Try
@@ -338,7 +369,7 @@ Public Class ProcessMonitoringTests
     Public Sub J12_ResultsRoundTripThroughXml()
         Dim dir = TempDir()
         Dim xmlFile = Path.Combine(dir, "r.xml")
-        Dim original As New ProcessMonitoringResults(ProcessEndType.Terminated, 5, "why", #1/2/2026 3:04:05 AM#, #1/2/2026 4:00:00 AM#, Nothing, Nothing)
+        Dim original As New ProcessMonitoringResults(ProcessEndType.Terminated, 5, "why", #1/2/2026 3:04:05 AM#, #1/2/2026 4:00:00 AM#, MinMaxAverage.FromValues({1.0, 3.0}), Nothing)
         original.ToFile(xmlFile)
         Dim back = ProcessMonitoringResults.FromFile(xmlFile)
         Assert.Equal(original.EndType, back.EndType)
@@ -346,6 +377,7 @@ Public Class ProcessMonitoringTests
         Assert.Equal("why", back.TerminateReason)
         Assert.Equal(original.StartTime, back.StartTime)
         Assert.Equal(original.EndTime, back.EndTime)
+        Assert.Equal(2.0, back.CpuUsagePercent.Average)
 
         Assert.Null(ProcessMonitoringResults.FromFile(Path.Combine(dir, "missing.xml")))
         File.WriteAllText(Path.Combine(dir, "broken.xml"), "not xml")
@@ -393,6 +425,14 @@ Public Class ProcessMonitoringTests
             Assert.True(WaitFor(events, FileMonitoringEventKind.NewContent))
             Threading.Thread.Sleep(200)
             Assert.Equal({"new 1", "new 2"}, Lines(events))
+
+            ' A file cut to a shorter text is tailed again from its start.
+            File.WriteAllText(logFile, "cut" & vbLf)
+            Dim until = DateTime.Now.AddSeconds(5)
+            While Lines(events).Length < 3 AndAlso DateTime.Now < until
+                Threading.Thread.Sleep(20)
+            End While
+            Assert.Equal({"new 1", "new 2", "cut"}, Lines(events))
         End Using
     End Sub
 

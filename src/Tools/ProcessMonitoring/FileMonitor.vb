@@ -192,7 +192,9 @@ Namespace VALSALOR.Tools.ProcessMonitoring
       Try
 
         Using file As System.IO.FileStream = System.IO.File.Open(Me.File_DPNE, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
-          ' Nothing is read unless the file has grown past LastReadPosition.
+          ' A file shorter than LastReadPosition was truncated or rotated: it is read again from the
+          ' start. Otherwise nothing is read unless the file has grown past LastReadPosition.
+          If file.Length < LastReadPosition Then LastReadPosition = 0
           If file.Length <= LastReadPosition Then Return  'this happens if new file starts with 0 bytes and then is filled partially. But the event is still fired...
 
           ' Detection reads from the start of the stream and moves its position, so the Seek must
@@ -242,9 +244,10 @@ Namespace VALSALOR.Tools.ProcessMonitoring
 
       If bom(0) = &H2B AndAlso bom(1) = &H2F AndAlso bom(2) = &H76 Then Return System.Text.Encoding.UTF7
       If bom(0) = &HEF AndAlso bom(1) = &HBB AndAlso bom(2) = &HBF Then Return System.Text.Encoding.UTF8
+      If bom(0) = &HFF AndAlso bom(1) = &HFE AndAlso bom(2) = 0 AndAlso bom(3) = 0 Then Return System.Text.Encoding.UTF32
       If bom(0) = &HFF AndAlso bom(1) = &HFE Then Return System.Text.Encoding.Unicode
       If bom(0) = &HFE AndAlso bom(1) = &HFF Then Return System.Text.Encoding.BigEndianUnicode
-      If bom(0) = 0 AndAlso bom(1) = 0 AndAlso bom(2) = &HFE AndAlso bom(3) = &HFF Then Return System.Text.Encoding.UTF32
+      If bom(0) = 0 AndAlso bom(1) = 0 AndAlso bom(2) = &HFE AndAlso bom(3) = &HFF Then Return New System.Text.UTF32Encoding(True, True)
 
       Return System.Text.Encoding.ASCII
     End Function

@@ -161,7 +161,10 @@ Namespace VALSALOR.Tools.ProcessMonitoring
         ' count.
         If potentialParentProcess IsNot Nothing AndAlso potentialParentProcess.Id = parentProcess.Id Then
           childProcesses.Add(proc)
+        Else
+          proc.Dispose()
         End If
+        If potentialParentProcess IsNot Nothing Then potentialParentProcess.Dispose()
       Next
 
       Return childProcesses
@@ -198,7 +201,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring
             KillAndDisposeProcess(proc)
           End If
         Next
-        rootProcess.Kill()
+        KillAndDisposeProcess(rootProcess)
       End If
     End Sub
 

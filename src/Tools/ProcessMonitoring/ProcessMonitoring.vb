@@ -202,7 +202,11 @@ Namespace VALSALOR.Tools.ProcessMonitoring
                            Not args.KillMonitoredProcess
                 '================================= end überwachungscode  ============================
 
-                result.StartTime = processToMonitor.StartTime
+                Try
+                    result.StartTime = processToMonitor.StartTime
+                Catch ex As Exception
+                    ' Kann sein, dass nicht lesbar; StartTime bleibt dann auf dem Vorgabewert
+                End Try
                 ' Exit is checked before the abort flag. A process that exits on its own while a
                 ' condition triggers is reported as Normal, not Terminated.
                 If processToMonitor.HasExited Then

@@ -28,13 +28,15 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
 
         ''' <summary>
         ''' Only one polling thread may exist; a second call while it exists only logs a warning.
-        ''' Both flags are reset, so a stopped monitor can be started again.
+        ''' Both flags and the start of a true run are reset, so a stopped monitor can be started
+        ''' again and counts its full time span anew.
         ''' </summary>
         Public Sub StartMonitoringAsync() Implements IAbortConditionMonitor.StartMonitoringAsync
             If monitoringThread Is Nothing Then
                 log.Debug("starting monitoring thread now")
                 AbortConditionTriggered_lp = False
                 StopMonitoringRequested = False
+                ClearAbortConditionTrueSince()
                 monitoringThread = New Thread(AddressOf StartMonitoring)
                 monitoringThread.Start()
             Else

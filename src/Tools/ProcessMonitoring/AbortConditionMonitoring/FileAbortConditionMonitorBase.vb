@@ -74,9 +74,10 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
         ''' </summary>
         Public Sub StartMonitoringAsync() Implements IAbortConditionMonitor.StartMonitoringAsync
             ' Only one thread per instance at a time. A second call while a thread exists only
-            ' logs a warning.
+            ' logs a warning. The stop flag is reset, so a stopped monitor can be started again.
             If monitoringThread Is Nothing Then
                 log.Debug("starting monitoring thread now")
+                StopMonitoringRequested = False
                 monitoringThread = New Thread(AddressOf StartMonitoring)
                 monitoringThread.Start()
             Else
@@ -193,7 +194,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
             Dim returnValue As New List(Of String)
             returnValue.Add(String.Format("            directory: {0}", directoryWithFilesToBeMonitored_lp.FullName))
             returnValue.Add(String.Format("             filemask: {0}", filemaskForFilesToBeMonitored_lp))
-            Dim filesToMonitor = FilesToMonitorCollection
+            Dim filesToMonitor = New List(Of String)(FilesToMonitorCollection)
             If filesToMonitor.Count > 0 Then
                 For Each fileToMonitor In filesToMonitor
                     returnValue.Add(String.Format("      monitoring file: {0}", Path.GetFileName(fileToMonitor)))

@@ -92,13 +92,15 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
                 If fi.LastWriteTimeUtc = fileContent.lastFileWriteTime And fi.Length = fileContent.lastFileLength Then
                     Return String.Empty
                 End If
-                'reset the next read position if the file was overwritten
-                If fi.Length < fileContent.lastFileLength Then fileContent.nextReadPosition = 0
+                'reset the next read position and the cached text if the file was overwritten
+                If fi.Length < fileContent.lastFileLength Then
+                    fileContent.nextReadPosition = 0
+                    fileContent.content.Length = 0
+                End If
                 'store file change info for next check comparison
                 fileContent.lastFileLength = fi.Length
-                ' Above, a file shorter than last seen is read again from offset 0. The new text
-                ' is appended after the cached text instead of replacing it, and both are
-                ' searched.
+                ' Above, a file shorter than last seen is read again from offset 0, and only its
+                ' new text is searched.
                 fileContent.lastFileWriteTime = fi.LastWriteTimeUtc
 
                 'cache only 1 MB + ten times the longest search string to prevent memoryLeak

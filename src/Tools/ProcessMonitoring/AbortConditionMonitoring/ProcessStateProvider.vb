@@ -43,16 +43,16 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
         End Sub
 
         Private Sub MemoryAveraging()
-            ' The first reading fills slots 0..1199, so averages equal that reading until the ring
-            ' has filled, instead of being pulled toward zero.
-            totalMemoryMeasures(0) = process.WorkingSet64 / 1024.0 / 1024.0
-            privateMemoryMeasures(0) = process.PrivateMemorySize64 / 1024.0 / 1024.0
-            For i As Integer = 1 To (memoryMeasureSeconds * memoryMeasureCountPerSecond * 2) - 1
-                totalMemoryMeasures(i) = totalMemoryMeasures(0)
-                privateMemoryMeasures(i) = privateMemoryMeasures(0)
-            Next
-
             Try
+                ' The first reading fills slots 0..1199, so averages equal that reading until the ring
+                ' has filled, instead of being pulled toward zero.
+                totalMemoryMeasures(0) = process.WorkingSet64 / 1024.0 / 1024.0
+                privateMemoryMeasures(0) = process.PrivateMemorySize64 / 1024.0 / 1024.0
+                For i As Integer = 1 To (memoryMeasureSeconds * memoryMeasureCountPerSecond * 2) - 1
+                    totalMemoryMeasures(i) = totalMemoryMeasures(0)
+                    privateMemoryMeasures(i) = privateMemoryMeasures(0)
+                Next
+
                 Do
                     process.Refresh()
                     ' Bytes divided by 1024 twice give MB.

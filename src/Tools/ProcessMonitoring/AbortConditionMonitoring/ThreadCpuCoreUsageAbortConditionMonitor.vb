@@ -15,7 +15,8 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
 
         Private processToMonitor As IProcessStateProvider
         ''' <summary>
-        ''' Keyed by ProcessThread.Id, so each thread id has at most one monitor.
+        ''' Keyed by ProcessThread.Id, so each thread id has at most one monitor. Changed and read
+        ''' only under SyncLock on the dictionary, because callers read it from other threads.
         ''' </summary>
         Private SingleThreadMonitors As New Dictionary(Of Integer, SingleThreadCpuCoreUsageAbortConditionMonitor)
         Private usagePercent_lp As Double
@@ -72,34 +73,36 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
             Do While Not StopMonitoringRequested
                 Dim monitorsToRemove As List(Of SingleThreadCpuCoreUsageAbortConditionMonitor) = New List(Of SingleThreadCpuCoreUsageAbortConditionMonitor)
 
-                ' remove terminated threads
-                For Each singleThreadMonitor As SingleThreadCpuCoreUsageAbortConditionMonitor In SingleThreadMonitors.Values
-                    If singleThreadMonitor.MonitoredThread.HasExited Then
-                        log.Debug("the thread #{0} has exited, the corresponding monitor will be stopped", singleThreadMonitor.MonitoredThread.ThreadId)
-                        monitorsToRemove.Add(singleThreadMonitor)
-                    End If
-                Next
-                For Each singleThreadMonitor As SingleThreadCpuCoreUsageAbortConditionMonitor In monitorsToRemove
-                    log.Debug("removing monitor for thread #{0}", singleThreadMonitor.MonitoredThread.ThreadId)
-                    SingleThreadMonitors.Remove(singleThreadMonitor.MonitoredThread.ThreadId)
-                    singleThreadMonitor.StopMonitoring()
-                Next
+                SyncLock SingleThreadMonitors
+                    ' remove terminated threads
+                    For Each singleThreadMonitor As SingleThreadCpuCoreUsageAbortConditionMonitor In SingleThreadMonitors.Values
+                        If singleThreadMonitor.MonitoredThread.HasExited Then
+                            log.Debug("the thread #{0} has exited, the corresponding monitor will be stopped", singleThreadMonitor.MonitoredThread.ThreadId)
+                            monitorsToRemove.Add(singleThreadMonitor)
+                        End If
+                    Next
+                    For Each singleThreadMonitor As SingleThreadCpuCoreUsageAbortConditionMonitor In monitorsToRemove
+                        log.Debug("removing monitor for thread #{0}", singleThreadMonitor.MonitoredThread.ThreadId)
+                        SingleThreadMonitors.Remove(singleThreadMonitor.MonitoredThread.ThreadId)
+                        singleThreadMonitor.StopMonitoring()
+                    Next
 
-                For Each processThread As ProcessThread In processToMonitor.GetProcessThreads()
-                    If Not SingleThreadMonitors.ContainsKey(processThread.Id) Then
+                    For Each processThread As ProcessThread In processToMonitor.GetProcessThreads()
+                        If Not SingleThreadMonitors.ContainsKey(processThread.Id) Then
 
-                        Dim processThreadToMonitor As New ProcessThreadStateProvider()
-                        processThreadToMonitor.Initialize(processThread, processToMonitor)
-                        ' Every thread monitor shares processToMonitor. Each constructor calls Run
-                        ' on it, and each Dispose disposes it.
-                        Dim singleThreadMonitor As New SingleThreadCpuCoreUsageAbortConditionMonitor(processToMonitor, processThreadToMonitor, usagePercent_lp, maximumTimespan, averagingTimespan)
-                        SingleThreadMonitors.Add(processThread.Id, singleThreadMonitor)
+                            Dim processThreadToMonitor As New ProcessThreadStateProvider()
+                            processThreadToMonitor.Initialize(processThread, processToMonitor)
+                            ' Every thread monitor shares processToMonitor. Each constructor calls Run
+                            ' on it, and each Dispose disposes it.
+                            Dim singleThreadMonitor As New SingleThreadCpuCoreUsageAbortConditionMonitor(processToMonitor, processThreadToMonitor, usagePercent_lp, maximumTimespan, averagingTimespan)
+                            SingleThreadMonitors.Add(processThread.Id, singleThreadMonitor)
 
-                        singleThreadMonitor.StartMonitoringAsync()
-                        AddHandler singleThreadMonitor.ProcessMonitoringStarted, AddressOf SingleThreadMonitorProcessMonitoringStarted
-                        AddHandler singleThreadMonitor.AbortConditionMonitorTriggered, AddressOf SingleThreadMonitorAbortConditionMonitorTriggered
-                    End If
-                Next
+                            singleThreadMonitor.StartMonitoringAsync()
+                            AddHandler singleThreadMonitor.ProcessMonitoringStarted, AddressOf SingleThreadMonitorProcessMonitoringStarted
+                            AddHandler singleThreadMonitor.AbortConditionMonitorTriggered, AddressOf SingleThreadMonitorAbortConditionMonitorTriggered
+                        End If
+                    Next
+                End SyncLock
 
                 ' 100 × 10 ms gives about one second between passes while still reacting to a stop
                 ' request within 10 ms.
@@ -128,11 +131,13 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
 
         Public ReadOnly Property AbortConditionTriggered As Boolean Implements IAbortConditionMonitor.AbortConditionTriggered
             Get
-                For Each singleThreadMonitor As SingleThreadCpuCoreUsageAbortConditionMonitor In SingleThreadMonitors.Values
-                    If singleThreadMonitor.AbortConditionTriggered Then
-                        Return True
-                    End If
-                Next
+                SyncLock SingleThreadMonitors
+                    For Each singleThreadMonitor As SingleThreadCpuCoreUsageAbortConditionMonitor In SingleThreadMonitors.Values
+                        If singleThreadMonitor.AbortConditionTriggered Then
+                            Return True
+                        End If
+                    Next
+                End SyncLock
                 Return False
             End Get
         End Property
@@ -141,11 +146,13 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
             Get
                 ' Returns the reason of the first triggered monitor, in the dictionary's
                 ' enumeration order.
-                For Each singleThreadMonitor As SingleThreadCpuCoreUsageAbortConditionMonitor In SingleThreadMonitors.Values
-                    If singleThreadMonitor.AbortConditionTriggered Then
-                        Return singleThreadMonitor.AbortReason
-                    End If
-                Next
+                SyncLock SingleThreadMonitors
+                    For Each singleThreadMonitor As SingleThreadCpuCoreUsageAbortConditionMonitor In SingleThreadMonitors.Values
+                        If singleThreadMonitor.AbortConditionTriggered Then
+                            Return singleThreadMonitor.AbortReason
+                        End If
+                    Next
+                End SyncLock
                 Return "no abort reason set"
             End Get
         End Property
@@ -157,14 +164,15 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
         End Function
 
         ''' <summary>
-        ''' Thread monitors are disposed first, then the monitoring thread is stopped and joined.
-        ''' With no monitoring thread, StopMonitoring only logs a warning.
+        ''' The monitoring thread is stopped and joined first, so it adds no monitor afterwards, then
+        ''' the thread monitors are disposed. With no monitoring thread, StopMonitoring only logs a
+        ''' warning.
         ''' </summary>
         Public Sub Dispose() Implements IDisposable.Dispose
+            StopMonitoring()
             For Each singleThreadMonitor As SingleThreadCpuCoreUsageAbortConditionMonitor In SingleThreadMonitors.Values
                 singleThreadMonitor.Dispose()
             Next
-            StopMonitoring()
         End Sub
 
     End Class

@@ -58,6 +58,9 @@ Namespace VALSALOR.Tools.ProcessMonitoring.Results
             End Set
         End Property
 
+        Public Property CpuUsagePercent As MinMaxAverage
+        Public Property MemoryUsageKb As MinMaxAverage
+
         ''' <summary>
         ''' Required by XmlSerializer for deserialization.
         ''' </summary>
@@ -71,6 +74,8 @@ Namespace VALSALOR.Tools.ProcessMonitoring.Results
             Me.TerminateReason = terminateReason
             Me.StartTime = startTime
             Me.EndTime = endTime
+            Me.CpuUsagePercent = cpuUsagePercent
+            Me.MemoryUsageKb = memoryUsageKb
         End Sub
 
         ''' <summary>

@@ -55,6 +55,7 @@ Public Class ResultAndConversionTests
 #Enable Warning BC40000
         Assert.Equal("""a b""", JF_Convert.JF_CParameterValueStr("a b"))
         Assert.Equal(1234.5, JF_Convert.JF_Val("1 234,5"))
+        Assert.Equal(1234.0, JF_Convert.JF_Val("1 234"))
         Assert.Equal(-1.0, JF_Convert.JF_Val("x,y", defaultValueIfConvertDidNotWorked:=-1))
     End Sub
 

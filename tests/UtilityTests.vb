@@ -28,6 +28,8 @@ Public Class UtilityTests
 
         IO.File.WriteAllText(file1, IO.File.ReadAllText(file1).Replace("a b", "a&#x1;b"))
         Assert.Equal("a b", ser.ReadFromXML_DPNE(Of Item)(file1).Name)
+        IO.File.WriteAllText(file1, IO.File.ReadAllText(file1).Replace("a&#x1;b", "a&#xB;b&#x9;c"))
+        Assert.Equal("a b" & vbTab & "c", ser.ReadFromXML_DPNE(Of Item)(file1).Name)
 
         Dim missing As Item = New Item
         Dim result = ser.ReadFromXML_DPNE(Of Item)(Path.Combine(dir, "none.xml"), missing)
@@ -95,6 +97,9 @@ Public Class UtilityTests
         Assert.Equal("select 1 ", JF_ToolsString.StringSqlRemoveSemicolon("select 1;" & vbCrLf))
         Assert.Equal(2, JF_ToolsString.StringSubStringsInStringCound("aaaa", "aa"))
         Assert.Equal("abc", JF_ToolsString.StringRemoveAllWordsBetweenWords("a[x]b[y]c", "[", "]"))
+        Assert.Equal("ab[y", JF_ToolsString.StringRemoveAllWordsBetweenWords("a[x]b[y", "[", "]"))
+        Assert.Equal("a b", JF_ToolsString.StringReplaceAllStringParst("a   b", "  ", " "))
+        Assert.Equal("xabxa", JF_ToolsString.StringReplaceAllStringParst("Aba", "a", "xa"))
     End Sub
 
     <Fact>
@@ -226,6 +231,7 @@ Public Class UtilityTests
         Assert.Equal("(col IN ('Meier') OR col LIKE 'O''Br%')", sql.ToString)
         Assert.Equal("(col IN ('Meier') OR col LIKE 'Mü%')", JF_ToolsSql.Filter_AddFilter_GenericSqlGen("col", "IN", "Meier, Mü*").ToString)
         Assert.Equal("col IN ('Meier', '')", JF_ToolsSql.Filter_AddFilter_GenericSqlGen("col", "IN", "Meier, ''").ToString)
+        Assert.Equal("a = 1", JF_ToolsSql.Filter_AddFilter_GenericSql_remove(New StringBuilder("a = 1"), "AND", "").ToString)
 
         Assert.Equal("Data Source=srv;Initial Catalog=db;User ID=u;Password=p;Connection Timeout=30;Persist Security Info=True;",
                      JF_ToolsSql.SqlServerDBConnectionStringGetFromTemplate("srv", "db", "u", "p", "30"))
@@ -319,6 +325,10 @@ Public Class UtilityTests
             New JF_Replace_cls.ReplaceRule_cls With {.Active = False, .ReplFromStr = "b", .ReplToStr = "x"},
             New JF_Replace_cls.ReplaceRule_cls With {.Active = True, .ReplFromStr = "bb", .ReplToStr = "c"}}
         Assert.Equal("cc", New JF_Replace_cls(rules).ReplaceExecute("aaab"))
+        rules = New List(Of JF_Replace_cls.ReplaceRule_cls) From {
+            New JF_Replace_cls.ReplaceRule_cls With {.ReplToStr = "x"},
+            New JF_Replace_cls.ReplaceRule_cls With {.ReplFromStr = "-"}}
+        Assert.Equal("ab", New JF_Replace_cls(rules).ReplaceExecute("a-b"))
 
         Dim sb As New StringBuilder("ab  " & vbCrLf)
         JF_StringBuilder.TrimEndBlankCrLf(sb)
@@ -354,6 +364,8 @@ Public Class UtilityTests
         AddHandler p.PropertyChanged, Sub(s, e) changed.Add(e.PropertyName)
         p.PosX = 15
         Assert.Equal({"ActualPosX", "PosX"}, changed)
+        p.OnPropertyChanged("")
+        Assert.Equal({"ActualPosX", "PosX", ""}, changed)
     End Sub
 
 End Class

@@ -132,9 +132,8 @@ Public Module JF_Convert
         ' "1234.5".
         Dim gettedValue As String = JF_ToolsString.StringTrimOnWordL(StringConvertToDouble, NumberDecimalSeparator, "")
         If gettedValue = "" Then
-            ' Without a fraction, only decimal separators are removed; group separators stay in
-            ' the text.
-            StringConvertToDouble = StringConvertToDouble.Replace(NumberDecimalSeparator, "")
+            ' Without a fraction, decimal and group separators are removed.
+            StringConvertToDouble = StringConvertToDouble.Replace(NumberDecimalSeparator, "").Replace(NumberGroupSeparator, "")
         Else
             StringConvertToDouble = StringConvertToDouble.Substring(0, StringConvertToDouble.Length - gettedValue.Length - 1).Replace(NumberGroupSeparator, "") & "." & gettedValue
         End If

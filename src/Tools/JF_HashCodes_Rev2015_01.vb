@@ -45,7 +45,9 @@ Public Class JF_HashCodes_Rev2015_01
                 Case Else
                     algorithmObj = New SHA1CryptoServiceProvider
             End Select
-            hashcode = algorithmObj.ComputeHash(stream_p)
+            Using algorithmObj
+                hashcode = algorithmObj.ComputeHash(stream_p)
+            End Using
         Catch ex As Exception
             Dim message = String.Format("Error while computing hashcode for stream: {0}", ex.Message)
             Throw New Exception(message, ex)

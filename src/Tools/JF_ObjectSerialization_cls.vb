@@ -121,11 +121,11 @@ Public Class JF_ObjectSerialization_cls
         Dim FileContent_wo0x01 As String = orgFileStream_p.ReadToEnd
         Dim FileContent = FileContent_wo0x01.Replace(ChrW(1), " "c)
 
-        ' i is written in decimal inside a hex reference. For example, i = 11 gives "&#x11;", not
-        ' "&#xB;". Only these 21 literal strings are replaced, and String.Replace matches them
-        ' case-sensitively.
-        For i As Integer = 0 To 20
-            FileContent = FileContent.Replace("&#x" & i.ToString & ";", " ")
+        ' The references to the control characters 0x00-0x1F that XML does not allow, written in
+        ' upper-case hex as the serializer writes them (i = 11 gives "&#xB;"), become blanks; tab,
+        ' line feed and carriage return are valid and stay. String.Replace matches case-sensitively.
+        For i As Integer = 0 To &H1F
+            If i <> 9 AndAlso i <> 10 AndAlso i <> 13 Then FileContent = FileContent.Replace("&#x" & Hex(i) & ";", " ")
         Next
 
         sw.Write(FileContent)

@@ -18,11 +18,10 @@ Public Class JF_Replace_cls
 	' Rules run in list order, and each rule works on the output of the rules before it.
 	For Each row In ReplaceRules
 	    With row
-		' The comparison ignores case. An empty ReplToStr always matches StartsWith, so such a
-		' rule is never applied.
-		If .Active And Not String_p.ToUpper.StartsWith(.ReplToStr.ToUpper) Then
-		    ' String.Replace is ordinal and case-sensitive, regardless of Option Compare Text. It
-		    ' throws when ReplFromStr is empty.
+		' The comparison ignores case. An empty ReplToStr deletes ReplFromStr, and a rule with an
+		' empty ReplFromStr has nothing to replace and is skipped.
+		If .Active And .ReplFromStr <> "" And (.ReplToStr = "" OrElse Not String_p.ToUpper.StartsWith(.ReplToStr.ToUpper)) Then
+		    ' String.Replace is ordinal and case-sensitive, regardless of Option Compare Text.
 		    String_p = String_p.Replace(.ReplFromStr, .ReplToStr)
 		End If
 	    End With

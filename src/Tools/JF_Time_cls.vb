@@ -152,8 +152,8 @@ Public Class JF_Time_cls
     ''' <returns>duration as string with unit, e.g. 1.23(sec)</returns>
     ''' <remarks></remarks>
     Public Shared Function DurationTimeResultToMinMilliseconds(ByVal StartDate As DateTime, ByVal EndDate As DateTime, ByVal PadLeft_with As Integer) As String
-        ' Width 3 and format "0.00" are fixed: 90 seconds give "1.50(min)".
-        Return DurationOfTimeSpann_toStr(EndDate.Subtract(StartDate), 3, "0.00", "(", ")")
+        ' The format "0.00" is fixed: 90 seconds with width 3 give "1.50(min)".
+        Return DurationOfTimeSpann_toStr(EndDate.Subtract(StartDate), PadLeft_with, "0.00", "(", ")")
     End Function
 
     '''<summary>check whether a point of time lies within a time span after a start point

@@ -322,7 +322,7 @@ Public Module JF_ToolsSql
     Public Function Filter_AddFilter_GenericSql_remove(ByVal SQL_p As System.Text.StringBuilder, ByVal SQLcondition_p As String, ByVal SQLtoAdd_p As String) As System.Text.StringBuilder
         If SQLtoAdd_p Is Nothing Then SQLtoAdd_p = String.Empty
         Dim Sqlnew As New Text.StringBuilder
-        If SQLtoAdd_p = "" Then Return Sqlnew
+        If SQLtoAdd_p = "" Then Return Sqlnew.Append(SQL_p)
         If SQL_p.Length > 0 Then
             Sqlnew.Append(SQL_p).Append(" ").Append(SQLcondition_p).Append(" ")
         End If

@@ -362,7 +362,13 @@ Namespace VALSALOR.Tools
         Do While intIFind > 0
           strRueck = Left(strRueck, Math.Max(intIFind - 1, 0)) & varStrReplaceBy & Mid(strRueck, intIFind + intNLeft)
           If bolOnlyFirst_p Then Return strRueck
-          intIFind = InStr(1, strRueck, varStrReplaceTo_p, CompareMethod_p)
+          ' A replacement that contains the searched text would be found again forever, so the
+          ' search then goes on after the inserted text.
+          If InStr(1, varStrReplaceBy, varStrReplaceTo_p, CompareMethod_p) > 0 Then
+            intIFind = InStr(intIFind + intNRepBy, strRueck, varStrReplaceTo_p, CompareMethod_p)
+          Else
+            intIFind = InStr(1, strRueck, varStrReplaceTo_p, CompareMethod_p)
+          End If
         Loop
       End If
 
@@ -631,7 +637,7 @@ Namespace VALSALOR.Tools
 
     ''' <summary>
     ''' Each pass removes every copy of the found block, left and right words included: "a[x]b[y]c"
-    ''' with "[" and "]" gives "abc".
+    ''' with "[" and "]" gives "abc". A left word without a right word after it stays.
     ''' </summary>
     Public Function StringRemoveAllWordsBetweenWords(ByVal strIn As String, ByVal strLeft As String, ByVal strRight As String, Optional ByVal bolOnlyFirst As Boolean = False) As String
       'remove words surrounded by strLeft and strRight; when bolOnlyFirst then only first parst
@@ -640,10 +646,11 @@ Namespace VALSALOR.Tools
 
       ' erstes wort:
       Do While Len(StringFindNextWordBetweenWord(strtmp, strLeft, strRight, 1, 0, "")) > 0
+        Dim strBefore As String = strtmp
         ' entferne den gefundenen Teil samt strLeft und strRight
         strtmp = StringReplaceAllStringParst(strtmp, strLeft & StringFindNextWordBetweenWord(strtmp, strLeft, strRight, 1, 0, "") & strRight, "", bolOnlyFirst)
-        ' Falls nur der erste String entferne soll -> exit
-        If bolOnlyFirst Then Exit Do
+        ' Falls nur der erste String entferne soll oder nichts entfernt wurde (kein rechtes Wort) -> exit
+        If bolOnlyFirst Or strtmp = strBefore Then Exit Do
       Loop
 
       StringRemoveAllWordsBetweenWords = strtmp

@@ -65,10 +65,10 @@ Public MustInherit Class PropertyChangedNotifyingBase
     Private Sub ResetDependentProperties(propertyName As String)
 
         Dim type As Type = Me.[GetType]()
-        ' The lookup uses the runtime type, so properties of derived classes are found.
-        ' propertyName must name a public property, because an unknown name leaves propInfo as
-        ' Nothing.
+        ' The lookup uses the runtime type, so properties of derived classes are found. An empty
+        ' or unknown name leaves propInfo as Nothing, and then no dependent is notified.
         Dim propInfo As PropertyInfo = type.GetProperty(propertyName)
+        If propInfo Is Nothing Then Return
 
         For Each correctiveProp As String In ResetAlsoFor(propInfo)
             OnPropertyChanged(correctiveProp)

@@ -16,9 +16,10 @@ Public Class WinFormsTests
     ''' Raises HelpRequested on a control, as WinForms does on F1.
     Private Class HelpTextBox
         Inherits TextBox
-        Public Sub PressF1()
-            OnHelpRequested(New HelpEventArgs(Point.Empty))
-        End Sub
+        Public Function PressF1() As HelpEventArgs
+            PressF1 = New HelpEventArgs(Point.Empty)
+            OnHelpRequested(PressF1)
+        End Function
     End Class
 
     ''' Closes the next message box through its first button and returns its title and texts.
@@ -66,7 +67,7 @@ Public Class WinFormsTests
         provider.Initialize(root, presenter)
         provider.EndInit()
 
-        inGroup.PressF1()
+        Assert.True(inGroup.PressF1().Handled)
         onForm.PressF1()
         Assert.Equal({Path.Combine(root, "Setup.pdf") & "|Port", Path.Combine(root, "Manual.pdf") & "|Intro"}, presenter.Shown)
 
@@ -78,6 +79,18 @@ Public Class WinFormsTests
                                         End Function, answer)
         Assert.Contains("Hilfedatei [" & Path.Combine(root, "Missing.PDF") & "] nicht gefunden.", seen)
         Assert.Equal(2, presenter.Shown.Count)
+
+        ' No document on the control, its parents or the provider: the missing ".pdf" is reported.
+        Dim bare As New PdfHelpProvider
+        Dim lone As New HelpTextBox
+        bare.SetSearchString(lone, "Port")
+        bare.Initialize(root, presenter)
+        bare.EndInit()
+        seen = AnswerNextMessageBox(Function()
+                                        lone.PressF1()
+                                        Return MsgBoxResult.Ok
+                                    End Function, answer)
+        Assert.Contains("Hilfedatei [" & Path.Combine(root, ".pdf") & "] nicht gefunden.", seen)
 
         Dim components As New Container
         components.Add(provider)
@@ -155,7 +168,7 @@ Public Class WinFormsTests
     Public Sub J23_FormStateIsSavedAndRestoredPerUser()
         Dim tools As New JF_GUIfrmTools("Long", "Short", "Inst")
         Dim box As New TextBox With {.Name = "box", .Text = "hello", .Width = 120, .Height = 30, .Left = 30, .Top = 20, .Multiline = True}
-        Dim picker As New DateTimePicker With {.Name = "picker", .ShowCheckBox = True, .Checked = True}
+        Dim picker As New DateTimePicker With {.Name = "picker", .ShowCheckBox = True, .Checked = True, .Value = #3/4/2026 5:06:07 AM#}
         Dim item As New ToolStripMenuItem With {.Name = "item", .Checked = True}
         tools.ControlOrg_SaveRestore_WinControl(LoadOrSave_Action.UserDefaultSave, box)
         tools.ControlOrg_WidthHeight_XYPos(LoadOrSave_Action.UserDefaultSave, box)
@@ -165,6 +178,7 @@ Public Class WinFormsTests
 
         box.Text = "" : box.Width = 50 : box.Height = 50 : box.Left = 0 : box.Top = 0
         picker.Checked = False
+        picker.Value = #1/1/2020#
         item.Checked = False
         tools.ControlOrg_SaveRestore_WinControl(LoadOrSave_Action.UserDefaultLoad, box)
         tools.ControlOrg_WidthHeight_XYPos(LoadOrSave_Action.UserDefaultLoad, box)
@@ -173,6 +187,7 @@ Public Class WinFormsTests
 
         Assert.Equal({"hello", "120", "30", "30", "20"}, {box.Text, CStr(box.Width), CStr(box.Height), CStr(box.Left), CStr(box.Top)})
         Assert.True(picker.Checked)
+        Assert.Equal(#3/4/2026 5:06:07 AM#, picker.Value)
         Assert.True(item.Checked)
         Assert.Equal("stored", tools.VarOrg_SaveRestore_Value(LoadOrSave_Action.UserDefaultLoad, "named", "", "dflt"))
         Assert.Equal("dflt", tools.VarOrg_SaveRestore_Value(LoadOrSave_Action.UserDefaultLoad, "never_" & Guid.NewGuid().ToString("N"), "", "dflt"))

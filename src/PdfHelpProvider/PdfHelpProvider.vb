@@ -137,6 +137,8 @@ Public Class PdfHelpProvider
 	Private Sub ControlHelpRequestedHandler(sender As Object, hlpevent As System.Windows.Forms.HelpEventArgs)
 		Dim control As Control = DirectCast(sender, Control)
 		ShowHelpForControl(control)
+		' Handled, so the request does not bubble to a registered parent and show help again.
+		hlpevent.Handled = True
 	End Sub
 	Private Function GetYoungestChildAtDesktopPoint(topControl As Control, desktopPoint As Point) As Control
 
@@ -179,13 +181,15 @@ Public Class PdfHelpProvider
 	''' Walks up the parent chain. An empty or Nothing value is taken from the nearest ancestor that
 	''' has one, ending at the provider's own PdfDocument and SearchString. Example: form
 	''' PdfDocument "Manual", a GroupBox with "Setup", and a TextBox inside it with nothing set: the
-	''' TextBox resolves to "Setup". When the control already has a stored entry, that entry itself
-	''' receives the inherited values, not a copy.
+	''' TextBox resolves to "Setup". A stored entry is copied, so the inherited values never
+	''' replace the control's own.
 	''' </summary>
 	Private Function GetRecursivePropertiesOf(control As Control) As Properties
 		Dim props As Properties = Nothing
 		If Not propertiesStore.TryGetValue(control, props) Then
 			props = New Properties
+		Else
+			props = New Properties With {.PdfDocument = props.PdfDocument, .SearchString = props.SearchString}
 		End If
 		Dim parentProps As Properties
 		If control.Parent IsNot Nothing Then
@@ -213,6 +217,8 @@ Public Class PdfHelpProvider
 		Dim props As Properties = GetRecursivePropertiesOf(control)
 		Dim pdfFileName As String = props.PdfDocument
 		Dim searchText As String = props.SearchString
+		' With no document set anywhere, the name is empty and the missing ".pdf" is reported.
+		If pdfFileName Is Nothing Then pdfFileName = String.Empty
 		' Adds the extension case-insensitively: "Manual" becomes "Manual.pdf", while "Guide.PDF"
 		' stays unchanged.
 		If Not pdfFileName.ToLower.EndsWith(".pdf") Then pdfFileName &= ".pdf"

@@ -141,7 +141,7 @@ Partial Public Class JF_GUIfrmTools
         Dim ScreenArraySizeY As Integer = 0
         ' Set the ScreenArraySizeY
         ' Minimale Höhe aller angeschlossenen Bildschirme
-        ScreenArraySizeY = System.Windows.Forms.Screen.AllScreens(0).WorkingArea.Size.Width
+        ScreenArraySizeY = System.Windows.Forms.Screen.AllScreens(0).WorkingArea.Size.Height
         For screeni = 0 To System.Windows.Forms.Screen.AllScreens.GetUpperBound(0)
             ScreenArraySizeY = Math.Min(ScreenArraySizeY, System.Windows.Forms.Screen.AllScreens(screeni).WorkingArea.Size.Height)
         Next
@@ -247,6 +247,9 @@ Partial Public Class JF_GUIfrmTools
         Try
             Select Case doLoadOrSave
                 Case LoadOrSave_Action.UserDefaultLoad '    _LoadUserDefault
+                    ' The stored date is restored first; a missing or unreadable entry keeps the
+                    ' current value.
+                    DateTimePicker_In.Value = JF_Tools.CTypeTryDefault(Of Date)(Me.MyApplSoftwareRegKey.GetValue(VarName1_lp), DateTimePicker_In.Value)
                     ' Checked is restored only if the stored text is "True", compared
                     ' case-insensitively under Option Compare Text. A missing entry unchecks the
                     ' picker.
@@ -310,8 +313,10 @@ Partial Public Class JF_GUIfrmTools
 
         Dim VarName_lp As String
         VarName_lp = Control_p.Name.ToString
-        ' Control_NameExtend_p is not part of this name, so controls with the same name share one
-        ' width entry.
+        If Control_NameExtend_p <> "" Then
+            ' As for the height, the extend goes after the name: "grid1_Main_Control_Width".
+            VarName_lp = VarName_lp + "_" + Control_NameExtend_p
+        End If
         VarName_lp = VarName_lp + "_Control_Width"
 
         Select Case LoadOrSave_Action_p

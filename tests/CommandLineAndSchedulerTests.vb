@@ -35,6 +35,10 @@ Public Class CommandLineAndSchedulerTests
         Assert.Equal(2L, DirectCast(b, Arguments).Big)
         Assert.Equal("out.txt", DirectCast(b, Arguments).Out)
         Assert.False(Tools.ApplCLAs_Parse(Args("-unknown", "1", "loose"), b))
+
+        Dim c As Object = New Arguments
+        Tools.ApplCLAs_Parse(Args("-out", "#d#\#user#", "-d", "C:", "-user", "bob"), c)
+        Assert.Equal("C:\bob", DirectCast(c, Arguments).Out)
     End Sub
 
     <Fact>
@@ -133,6 +137,8 @@ Public Class CommandLineAndSchedulerTests
         Assert.False(s.ScheduleString_is_AtEndOfTime())
         s.ScheduleString_Valid_by_Time(#12/17/2026 8:00:00 AM#, Schedule.Replace("/", "-"), TimeSpan.Zero, 4, 30)
         Assert.True(s.ScheduleString_is_AtEndOfTime())
+        s.ScheduleString_Valid_by_Time(#12/15/2026 8:00:00 AM#, "[TS=08:00;DA=2026/12/01-2026/12/16]", TimeSpan.Zero, 4, 30)
+        Assert.False(s.ScheduleString_is_AtEndOfTime())
 
         Dim left As Date = #12/16/2026 10:00:00 AM#
         Dim right As Date = #12/16/2026 11:00:00 AM#

@@ -107,8 +107,11 @@ Public Class TimeScheduler_cls
                             Select Case Command_ToUpper.ToUpper()
                                 Case "TS"
                                     Dim TimePeriodOrPoint_TS_strArray_Value As String() = Value_Trim.Split(New String() {"-"}, StringSplitOptions.RemoveEmptyEntries)
-                                    DateTime_Time_Max = TimeGetMax(DateTime_Time_Max, JF_Tools.CTypeTryDefault(Of Date)(TimePeriodOrPoint_TS_strArray_Value(0), #1/1/1900#))
-                                    DateTime_Time_Max = TimeGetMax(DateTime_Time_Max, JF_Tools.CTypeTryDefault(Of Date)(TimePeriodOrPoint_TS_strArray_Value(1), #1/1/1900#))
+                                    ' As in the validation, only a TS value of exactly two parts counts.
+                                    If TimePeriodOrPoint_TS_strArray_Value.GetUpperBound(0) = 1 Then
+                                        DateTime_Time_Max = TimeGetMax(DateTime_Time_Max, JF_Tools.CTypeTryDefault(Of Date)(TimePeriodOrPoint_TS_strArray_Value(0), #1/1/1900#))
+                                        DateTime_Time_Max = TimeGetMax(DateTime_Time_Max, JF_Tools.CTypeTryDefault(Of Date)(TimePeriodOrPoint_TS_strArray_Value(1), #1/1/1900#))
+                                    End If
 
                                 Case "TP"
                                     DateTime_Time_Max = TimeGetMax(DateTime_Time_Max, JF_Tools.CTypeTryDefault(Of Date)(Value_Trim, #1/1/1900#))
@@ -426,9 +429,8 @@ Public Class TimeScheduler_cls
                                         ' Datum und Tag-abhängig weitersetzen
                                         If TimePointOfShedulerDef_DateTime.Year <= 1 Then ' ermittelten Datumzeitwert mit ergänzten aktuellen Datum setzen (nur wenn Jahr<=1 
                                             ' A value without a date part parses to year 1. It is
-                                            ' placed on the current clock date (Now), not on the
-                                            ' date of TimePointCompare_p.
-                                            TimePointOfShedulerDef_DateTime = Now.Date.AddTicks(TimePointOfShedulerDef_DateTime.TimeOfDay.Ticks())
+                                            ' placed on the date of TimePointCompare_p.
+                                            TimePointOfShedulerDef_DateTime = TimePointCompare_p.Date.AddTicks(TimePointOfShedulerDef_DateTime.TimeOfDay.Ticks())
                                         End If
 
                                         ' Ermitteln, ob und wann der Prozess laufen soll 
@@ -441,7 +443,7 @@ Public Class TimeScheduler_cls
                                             ' whatever other tokens that segment holds.
                                             TimePointOfShedulerDef_Test_DateTime = JF_Tools.CTypeTryDefault(Of Date)(JF_ToolsString.StringFindNextWordBetweenWord(Me.TimeScheduleSegmentNext.Trim(), "TP=", " ", 1, 0, "").Split(";"c)(0), #1/1/1900#)
                                             If TimePointOfShedulerDef_Test_DateTime.Year <= 1 Then ' ermittelten Datumzeitwert mit ergänzten aktuellen Datum setzen (nur wenn Jahr<=1 
-                                                TimePointOfShedulerDef_Test_DateTime = Now.Date.AddTicks(TimePointOfShedulerDef_Test_DateTime.TimeOfDay.Ticks())
+                                                TimePointOfShedulerDef_Test_DateTime = TimePointCompare_p.Date.AddTicks(TimePointOfShedulerDef_Test_DateTime.TimeOfDay.Ticks())
                                             End If
                                         End If
                                         ' Teil3: Entweder P2 Test_Datum existiert nicht oder P2 ist auch der ≤1 d.h. ist die gleiche 

@@ -387,7 +387,7 @@ Public Class Tools
         Dim GitterNameStartIndex As Integer = startIndex1 + 1
         Dim GitterNameEndIndex As Integer = startIndex2 - 1
         'Indexes prüfen
-        If GitterNameEndIndex <= GitterNameStartIndex Then Return Nothing
+        If GitterNameEndIndex < GitterNameStartIndex Then Return Nothing
         Dim GitterNameLength As Integer = GitterNameEndIndex - GitterNameStartIndex + 1
 
         ' Example: "#AB#rest" gives "AB" (start 1, length 2) and returns "rest". A closing '#' is

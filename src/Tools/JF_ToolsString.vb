@@ -359,12 +359,13 @@ Namespace VALSALOR.Tools
       If Not varStrReplaceBy = varStrReplaceTo_p Then
         strFind_p = str_p
         intIFind = InStr(1, str_p, varStrReplaceTo_p, CompareMethod_p)
+        ' A replacement that contains the searched text would be found again forever, so the
+        ' search then goes on after the inserted text.
+        Dim bolReplaceByContainsFind As Boolean = InStr(1, varStrReplaceBy, varStrReplaceTo_p, CompareMethod_p) > 0
         Do While intIFind > 0
           strRueck = Left(strRueck, Math.Max(intIFind - 1, 0)) & varStrReplaceBy & Mid(strRueck, intIFind + intNLeft)
           If bolOnlyFirst_p Then Return strRueck
-          ' A replacement that contains the searched text would be found again forever, so the
-          ' search then goes on after the inserted text.
-          If InStr(1, varStrReplaceBy, varStrReplaceTo_p, CompareMethod_p) > 0 Then
+          If bolReplaceByContainsFind Then
             intIFind = InStr(intIFind + intNRepBy, strRueck, varStrReplaceTo_p, CompareMethod_p)
           Else
             intIFind = InStr(1, strRueck, varStrReplaceTo_p, CompareMethod_p)

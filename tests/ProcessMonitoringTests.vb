@@ -366,6 +366,23 @@ Public Class ProcessMonitoringTests
     End Sub
 
     <Fact>
+    Public Sub J11_FileRuleReportCanBeReadWhileFilesAppear()
+        Dim dir = TempDir()
+        Using monitor As New FileLastWriteTimeAbortConditionMonitor(New DirectoryInfo(dir), "*.log", True, TimeSpan.FromHours(1))
+            monitor.StartMonitoringAsync()
+            For i = 1 To 3000
+                File.WriteAllText(Path.Combine(dir, i & ".log"), "")
+            Next
+            Dim until = DateTime.Now.AddSeconds(20)
+            Threading.Tasks.Parallel.For(0, 4, Sub(reader)
+                                                   While monitor.GetMonitorConditionsInfo().Count < 3003 AndAlso DateTime.Now < until
+                                                   End While
+                                               End Sub)
+            Assert.True(DateTime.Now < until)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J12_ResultsRoundTripThroughXml()
         Dim dir = TempDir()
         Dim xmlFile = Path.Combine(dir, "r.xml")

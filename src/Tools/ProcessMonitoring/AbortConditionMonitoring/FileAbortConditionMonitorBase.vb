@@ -59,7 +59,8 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
         Protected ReadOnly Property FilesToMonitorCollection() As ICollection(Of String)
             Get
                 ' Returns the live list, not a copy. It is changed only on the monitoring thread,
-                ' just before each condition check.
+                ' just before each condition check, under a lock on the list. Other threads copy
+                ' it under the same lock.
                 Return filesToMonitor_lp
             End Get
         End Property
@@ -121,20 +122,22 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
                 ' walks a copy because the list is changed inside it.
                 currentlyExistingFiles = GetCurrentExistingFiles()
 
-                'remove no longer existing files
-                For Each fileToMonitor_DPNE_L In New List(Of String)(filesToMonitor_lp)
-                    If currentlyExistingFiles.Contains(fileToMonitor_DPNE_L) = False Then
-                        log.Info("Removing no longer existing file [{0}] from content check.", fileToMonitor_DPNE_L)
-                        filesToMonitor_lp.Remove(fileToMonitor_DPNE_L)
-                    End If
-                Next
-                'add new existing files
-                For Each existingFile_DPNE_L In currentlyExistingFiles
-                    If filesToMonitor_lp.Contains(existingFile_DPNE_L) = False Then
-                        log.Info("Including file [{0}] to content check.", existingFile_DPNE_L)
-                        filesToMonitor_lp.Add(existingFile_DPNE_L)
-                    End If
-                Next
+                SyncLock filesToMonitor_lp
+                    'remove no longer existing files
+                    For Each fileToMonitor_DPNE_L In New List(Of String)(filesToMonitor_lp)
+                        If currentlyExistingFiles.Contains(fileToMonitor_DPNE_L) = False Then
+                            log.Info("Removing no longer existing file [{0}] from content check.", fileToMonitor_DPNE_L)
+                            filesToMonitor_lp.Remove(fileToMonitor_DPNE_L)
+                        End If
+                    Next
+                    'add new existing files
+                    For Each existingFile_DPNE_L In currentlyExistingFiles
+                        If filesToMonitor_lp.Contains(existingFile_DPNE_L) = False Then
+                            log.Info("Including file [{0}] to content check.", existingFile_DPNE_L)
+                            filesToMonitor_lp.Add(existingFile_DPNE_L)
+                        End If
+                    Next
+                End SyncLock
 
                 ' The event is raised before abortConditionTriggered_lp is set. A handler that
                 ' reads AbortConditionTriggered during the event still sees False. After a trigger
@@ -194,7 +197,10 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
             Dim returnValue As New List(Of String)
             returnValue.Add(String.Format("            directory: {0}", directoryWithFilesToBeMonitored_lp.FullName))
             returnValue.Add(String.Format("             filemask: {0}", filemaskForFilesToBeMonitored_lp))
-            Dim filesToMonitor = New List(Of String)(FilesToMonitorCollection)
+            Dim filesToMonitor As List(Of String)
+            SyncLock filesToMonitor_lp
+                filesToMonitor = New List(Of String)(FilesToMonitorCollection)
+            End SyncLock
             If filesToMonitor.Count > 0 Then
                 For Each fileToMonitor In filesToMonitor
                     returnValue.Add(String.Format("      monitoring file: {0}", Path.GetFileName(fileToMonitor)))

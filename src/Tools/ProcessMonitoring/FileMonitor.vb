@@ -207,10 +207,10 @@ Namespace VALSALOR.Tools.ProcessMonitoring
 
           Do
             ' Reads 10240-byte chunks until a short read marks the end of the file.
-            bytesRead = file.Read(bytes, 0, 10240)
+            bytesRead = file.Read(bytes, 0, bytes.Length)
             LastReadPosition += bytesRead
             contents.Append(encoding.GetString(bytes, 0, bytesRead))
-          Loop While (bytesRead = 10240)
+          Loop While (bytesRead = bytes.Length)
         End Using
 
         ' CRLF must be replaced before lone CR. The other order would turn each CRLF into two LFs

@@ -89,10 +89,9 @@ Namespace VALSALOR.Tools.ProcessMonitoring
     Public Shared Function GetProcessNameAndId(ByVal process As Process) As ProcessNameAndId
       If process IsNot Nothing Then
         Try
-          Dim procNameAndId As New ProcessNameAndId With {
+          Return New ProcessNameAndId With {
               .Id = process.Id,
               .Name = process.ProcessName}
-          Return procNameAndId
         Catch ex As Exception
           ' The process has exited or cannot be read: the empty struct below.
         End Try

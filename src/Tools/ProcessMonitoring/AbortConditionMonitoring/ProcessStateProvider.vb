@@ -22,8 +22,8 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
         ''' pointer and pointer+600, so reading up to 600 entries upward from pointer never wraps.
         ''' With pointer 590, a 100-sample read covers 590..689, where 600..689 mirror 0..89.
         ''' </summary>
-        Private totalMemoryMeasures(1200) As Double
-        Private privateMemoryMeasures(1200) As Double
+        Private totalMemoryMeasures(memoryMeasureCount * 2) As Double
+        Private privateMemoryMeasures(memoryMeasureCount * 2) As Double
 
         Public Sub Initialize(ByVal process As System.Diagnostics.Process, processUsesNCores As Integer) Implements IProcessStateProvider.Initialize
             Me.process = process
@@ -48,7 +48,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
                 ' has filled, instead of being pulled toward zero.
                 totalMemoryMeasures(0) = process.WorkingSet64 / 1024.0 / 1024.0
                 privateMemoryMeasures(0) = process.PrivateMemorySize64 / 1024.0 / 1024.0
-                For i As Integer = 1 To (memoryMeasureSeconds * memoryMeasureCountPerSecond * 2) - 1
+                For i As Integer = 1 To (memoryMeasureCount * 2) - 1
                     totalMemoryMeasures(i) = totalMemoryMeasures(0)
                     privateMemoryMeasures(i) = privateMemoryMeasures(0)
                 Next
@@ -87,11 +87,11 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
             ' entries. A timespan under 0.05 s rounds to 0 entries, giving 0/0, which is NaN.
             Dim requestedMeasureCount As Integer = CInt(averageTimespan.TotalSeconds * memoryMeasureCountPerSecond)
             If requestedMeasureCount > memoryMeasureCount Then requestedMeasureCount = memoryMeasureCount
-            Dim sumOfPrivateMemorySizeWorkingSetInMegaBytes As Double = 0
+            Dim sumOfTotalMemoryInMegaBytes As Double = 0
             For i As Integer = memoryMeasuresPointer To memoryMeasuresPointer + (requestedMeasureCount - 1)
-                sumOfPrivateMemorySizeWorkingSetInMegaBytes += totalMemoryMeasures(i)
+                sumOfTotalMemoryInMegaBytes += totalMemoryMeasures(i)
             Next
-            Return sumOfPrivateMemorySizeWorkingSetInMegaBytes / requestedMeasureCount
+            Return sumOfTotalMemoryInMegaBytes / requestedMeasureCount
         End Function
 
         ''' <summary>
@@ -136,8 +136,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
                     Dim timeSinceLastSample As TimeSpan = Date.Now.Subtract(sampleTime)
                     Dim processorTimeUsageInThisSampleTime As TimeSpan = process.TotalProcessorTime.Subtract(lastAccumulatedProcessorTime)
                     Dim processorTimeUsagePerCore As TimeSpan = TimeSpan.FromMilliseconds(processorTimeUsageInThisSampleTime.TotalMilliseconds / processUsesNCores)
-                    Dim cpuTimeUsagePercent As Double = ((100D / timeSinceLastSample.TotalMilliseconds) * processorTimeUsagePerCore.TotalMilliseconds)
-                    cpuUsagePercent = cpuTimeUsagePercent
+                    cpuUsagePercent = ((100D / timeSinceLastSample.TotalMilliseconds) * processorTimeUsagePerCore.TotalMilliseconds)
                 Catch ex As Exception
                     Dim msg As String = String.Format("Error collection CPU statistics: {0}", ex.Message)
                     log.WarnException(msg, ex)
@@ -159,7 +158,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
 
         Public Function GetProcessThreads() As System.Collections.Generic.IEnumerable(Of System.Diagnostics.ProcessThread) Implements IProcessStateProvider.GetProcessThreads
             Dim threadsToReturn As IList(Of ProcessThread) = New List(Of ProcessThread)(process.Threads.Count)
-            For Each thread As System.Diagnostics.ProcessThread In CType(process.Threads, System.Collections.IEnumerable)
+            For Each thread As System.Diagnostics.ProcessThread In process.Threads
                 threadsToReturn.Add(thread)
             Next
             Return threadsToReturn

@@ -7,8 +7,8 @@ Namespace VALSALOR.Tools.ProcessMonitoring
 		Inherits EventArgs
 
         Private WaitTime_lp As TimeSpan
-        Sub New(ByVal waitTimeLp As TimeSpan)
-            WaitTime_lp = waitTimeLp
+        Sub New(ByVal waitTime As TimeSpan)
+            WaitTime_lp = waitTime
         End Sub
         Public ReadOnly Property WaitTime As TimeSpan
             Get

@@ -57,11 +57,11 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
                 Return False
             End If
             For Each monitoredFile_DPNE_L In FilesToMonitorCollection
-                Dim fsw = FileContains(monitoredFile_DPNE_L, contentToSearchFor)
+                Dim foundSearchString = FileContains(monitoredFile_DPNE_L, contentToSearchFor)
                 ' FileContains returns String.Empty for both no match and a read failure, so a
                 ' failure never triggers. The first file with a match wins and sets the reason.
-                If fsw <> String.Empty Then
-                    abortReason_lp = String.Format("file {0} contains the string ""{1}""", monitoredFile_DPNE_L, fsw)
+                If foundSearchString <> String.Empty Then
+                    abortReason_lp = String.Format("file {0} contains the string ""{1}""", monitoredFile_DPNE_L, foundSearchString)
                     log.Debug(abortReason_lp)
                     Return True
                 End If

@@ -56,7 +56,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
         Protected Overrides Function GetCurrentMonitorAbortConditionState() As Boolean
             ' A Static local in an instance method is kept per instance across calls. NaN means no
             ' reference reading has been taken yet.
-            Static medianMemoryUsageInMegabytes As Double = Double.NaN
+            Static referenceMemoryUsageInMegabytes As Double = Double.NaN
             Dim currentMemoryUsageInMegabytes As Double = GetMemoryUsageMb.Invoke(memoryUsageAveragingTimespan)
 
             Select Case measureMode_lp
@@ -66,17 +66,17 @@ Namespace VALSALOR.Tools.ProcessMonitoring.AbortConditionMonitoring
                     Return currentMemoryUsageInMegabytes > usageMb_lp
                 Case MeasureMode.percentWindow
                     ' The first reading after a start or reset becomes the reference for the band.
-                    If Double.IsNaN(medianMemoryUsageInMegabytes) Then
-                        medianMemoryUsageInMegabytes = currentMemoryUsageInMegabytes
+                    If Double.IsNaN(referenceMemoryUsageInMegabytes) Then
+                        referenceMemoryUsageInMegabytes = currentMemoryUsageInMegabytes
                     End If
                     ' With usageMb 50 and reference 400, readings from 350 to 450 count as true,
                     ' both edges included.
-                    If currentMemoryUsageInMegabytes >= medianMemoryUsageInMegabytes - usageMb_lp And currentMemoryUsageInMegabytes <= medianMemoryUsageInMegabytes + usageMb_lp Then
+                    If currentMemoryUsageInMegabytes >= referenceMemoryUsageInMegabytes - usageMb_lp And currentMemoryUsageInMegabytes <= referenceMemoryUsageInMegabytes + usageMb_lp Then
                         Return True
                     Else
                         ' Leaving the band clears the reference, so the next reading starts a new
                         ' band and this call reports false.
-                        medianMemoryUsageInMegabytes = Double.NaN
+                        referenceMemoryUsageInMegabytes = Double.NaN
                         Return False
                     End If
                 Case Else

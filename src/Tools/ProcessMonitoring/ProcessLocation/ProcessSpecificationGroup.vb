@@ -9,7 +9,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.ProcessLocation
 #Region "Fields"
 
         ''' Gruppenmember
-        Private processSpeficications As New List(Of IProcessSpecification)
+        Private processSpecifications As New List(Of IProcessSpecification)
 
 #End Region 'Fields
 
@@ -49,14 +49,14 @@ Namespace VALSALOR.Tools.ProcessMonitoring.ProcessLocation
         ''' Fügt processSpecification member hinzu
         Public Sub Add(processSpecification As IProcessSpecification)
             ' There is no duplicate check. Adding the same rule twice only repeats its test.
-            processSpeficications.Add(processSpecification)
+            processSpecifications.Add(processSpecification)
         End Sub
 
         ''' Gibt zurück, ob alle processSpecification member auf den Prozess zutreffen (bool)
         Public Function Matches(process As Process) As Boolean Implements IProcessSpecification.Matches
             ' Logical AND that stops at the first failing member. An empty group returns False,
             ' never True.
-            For Each processSpec As IProcessSpecification In processSpeficications
+            For Each processSpec As IProcessSpecification In processSpecifications
                 ' Eine Spezifikation passt nicht -> kein Treffer
                 If Not processSpec.Matches(process) Then
                     Return False
@@ -64,7 +64,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.ProcessLocation
             Next
 
             ' sichergehen, dass in der Tat Spezifikationen hinzugefügt wurden, sonst nie true zurückliefern!
-            Return processSpeficications.Count > 0
+            Return processSpecifications.Count > 0
         End Function
 
         ''' Bildet Prozessfindungs-Regeln für Debug als string ab
@@ -73,7 +73,7 @@ Namespace VALSALOR.Tools.ProcessMonitoring.ProcessLocation
             ' empty string.
             Dim result As New StringBuilder
 
-            For Each processSpec As IProcessSpecification In processSpeficications
+            For Each processSpec As IProcessSpecification In processSpecifications
                 If result.Length > 0 Then
                     result.Append("/")
                 End If

@@ -6,8 +6,8 @@ Namespace VALSALOR.Tools.ProcessMonitoring.ProcessLocation
 		Inherits EventArgs
 
         Private WaitTime_lp As TimeSpan
-        Sub New(ByVal waitTimeLp As TimeSpan)
-            WaitTime_lp = waitTimeLp
+        Sub New(ByVal waitTime As TimeSpan)
+            WaitTime_lp = waitTime
         End Sub
         Public ReadOnly Property WaitTime As TimeSpan
             Get

@@ -15,7 +15,7 @@ Public Module JF_Convert
     ''' <return>Object as Date / </return>
     ''' <remarks></remarks>
     <Obsolete("Hallo Tim, ist ein Vorschlag das allgemeingültig zu halten: Use CTypeTry(Of DateTime)(ObjectToConvert) or CTypeTryDefault(Of DateTime)(ObjectToConvert, DefaultDateValue)", False)> _
-    Public Function JF_CDate(ByVal Obj_in As Object, Optional ByVal DefaultValueOnEx As Date = #1/1/1900#) As Date
+    Public Function JF_CDate(ByVal Obj_in As Object, Optional ByVal DefaultValueOnEx As Date = JF_ToolsFile.JF_DateReset) As Date
         Try
             ' Values that IsNull reports as null skip conversion and return the default.
             If JF_NullValues_NZ.NullValues.IsNull(Obj_in) Then Return DefaultValueOnEx
@@ -33,7 +33,7 @@ Public Module JF_Convert
     ''' <return>Object as Integer / </return>
     ''' <remarks></remarks>
     <Obsolete("Hallo Tim, ist ein Vorschlag das allgemeingültig zu halten: Use CTypeTry(Of Integer)(ObjectToConvert) or CTypeTryDefault(Of Integer)(ObjectToConvert, DefaultIntegerValue)", False)> _
-    Public Function JF_CInt(ByVal Obj_in As Object, Optional ByVal DefaultValueOnEx As Integer = -214748364) As Integer
+    Public Function JF_CInt(ByVal Obj_in As Object, Optional ByVal DefaultValueOnEx As Integer = JF_ToolsFile.JF_IntegerReset) As Integer
         Try
             If JF_NullValues_NZ.NullValues.IsNull(Obj_in) Then Return DefaultValueOnEx
             ' CInt rounds fractions to the nearest even number, e.g. 2.5 gives 2, and parses text
@@ -52,7 +52,7 @@ Public Module JF_Convert
     ''' <return>Object as Long / </return>
     ''' <remarks></remarks>
     <Obsolete("Hallo Tim, ist ein Vorschlag das allgemeingültig zu halten: Use CTypeTry(Of Long)(ObjectToConvert) or CTypeTryDefault(Of Long)(ObjectToConvert, DefaultLongValue)", False)> _
-    Public Function JF_CLng(ByVal Obj_in As Object, Optional ByVal DefaultValueOnEx As Long = -9223372036854775807L) As Long
+    Public Function JF_CLng(ByVal Obj_in As Object, Optional ByVal DefaultValueOnEx As Long = JF_ToolsFile.JF_LongReset) As Long
         Try
             If JF_NullValues_NZ.NullValues.IsNull(Obj_in) Then Return DefaultValueOnEx
             Return CLng(Obj_in)
@@ -120,9 +120,9 @@ Public Module JF_Convert
     ''' <returns>Double if works</returns>
     ''' <remarks>Parameters optional</remarks>
     Public Function JF_Val(ByVal StringConvertToDouble As String, _
-                           Optional ByVal NumberGroupSeparator As Char = CChar(" "), _
-                           Optional ByVal NumberDecimalSeparator As Char = CChar(","), _
-                           Optional ByVal defaultValueIfConvertDidNotWorked As Double = -9.2233720368547758E+18) _
+                           Optional ByVal NumberGroupSeparator As Char = " "c, _
+                           Optional ByVal NumberDecimalSeparator As Char = ","c, _
+                           Optional ByVal defaultValueIfConvertDidNotWorked As Double = JF_ToolsFile.JF_DoubleReset) _
     As Double
         'ReturnValue
         Dim retDouble As Double

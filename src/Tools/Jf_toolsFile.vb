@@ -85,7 +85,7 @@ Public Module JF_ToolsFile
             fol = Nothing
         End Try
         If fol IsNot Nothing AndAlso fol.Count > 0 Then
-            Return CStr(fol.Item(0))
+            Return fol.Item(0)
         Else
             Return ""
         End If
@@ -177,8 +177,6 @@ Public Module JF_ToolsFile
     ''' History End
     ''' </history>
     Function FileFindInPath(ByVal FileMask_NE_p As String, Optional ByVal Path_p As String = "") As String
-        Dim res As String = ""
-
         ' When no path is given, the literal "%path%" is passed to StringEnvironValuesGet and its
         ' result is split on Path.PathSeparator.
         If Path_p = "" Then
@@ -191,8 +189,7 @@ Public Module JF_ToolsFile
             Try
                 If Pa <> "" Then
                     For Each s As String In My.Computer.FileSystem.GetFiles(Pa, FileIO.SearchOption.SearchTopLevelOnly, New String() {FileMask_NE_p})
-                        res = s
-                        Return res
+                        Return s
                     Next
                 End If
             Catch ex As Exception
@@ -607,13 +604,13 @@ Public Module JF_ToolsFile
         ' The checks compare the enum's numeric value, so each higher value adds a part. 1 gives
         ' the date, 2 adds the hour, 4 the minute, and 8 and 16 the second. A new enum value must
         ' keep this order. Example: 2011-12-31 14:05:09 with 8 gives "2011-12-31_14-05-09".
-        If 2 <= DateTimeFormat_enum_p Then
+        If DateTimeFormat_enum.Format_YYMMDDH <= DateTimeFormat_enum_p Then
             res &= "_" & DateTime_p.Hour.ToString.PadLeft(2, "0"c)
         End If
-        If 4 <= DateTimeFormat_enum_p Then
+        If DateTimeFormat_enum.Format_YYMMDDHM <= DateTimeFormat_enum_p Then
             res &= "-" & DateTime_p.Minute.ToString.PadLeft(2, "0"c)
         End If
-        If 8 <= DateTimeFormat_enum_p Then
+        If DateTimeFormat_enum.Format_YYMMDDHMS <= DateTimeFormat_enum_p Then
             res &= "-" & DateTime_p.Second.ToString.PadLeft(2, "0"c)
         End If
         Return res
@@ -649,18 +646,18 @@ Public Module JF_ToolsFile
         Dim res As String = DateTime_p.Year.ToString.Substring(2) _
                           & DateTime_p.Month.ToString.PadLeft(2, "0"c) _
                           & DateTime_p.Day.ToString.PadLeft(2, "0"c)
-        If 2 <= DateTimeFormat_enum_p Then
+        If DateTimeFormat_enum.Format_YYMMDDH <= DateTimeFormat_enum_p Then
             res &= DateTime_p.Hour.ToString.PadLeft(2, "0"c)
         End If
-        If 4 <= DateTimeFormat_enum_p Then
+        If DateTimeFormat_enum.Format_YYMMDDHM <= DateTimeFormat_enum_p Then
             res &= DateTime_p.Minute.ToString.PadLeft(2, "0"c)
         End If
-        If 8 <= DateTimeFormat_enum_p Then
+        If DateTimeFormat_enum.Format_YYMMDDHMS <= DateTimeFormat_enum_p Then
             res &= DateTime_p.Second.ToString.PadLeft(2, "0"c)
         End If
         ' Value 16 throws away the compact parts built above and returns the separated form, for
         ' example "2011-12-31_14-05-09".
-        If 16 <= DateTimeFormat_enum_p Then
+        If DateTimeFormat_enum.Format_YYYY_MM_DD_H_M_S <= DateTimeFormat_enum_p Then
             res = DateTime_p.Year.ToString & "-" _
                           & DateTime_p.Month.ToString.PadLeft(2, "0"c) & "-" _
                            & DateTime_p.Day.ToString.PadLeft(2, "0"c) _

@@ -14,20 +14,20 @@ Public Module JF_ToolsSql
     Public Class Sql_WildcardConvert_Results
 
         Private ReadOnly originalString_lp As String
-        Private ReadOnly asStringBuilderLp As System.Text.StringBuilder
+        Private ReadOnly asStringBuilder_lp As System.Text.StringBuilder
         Private asString_lp As String = Nothing
         Private ReadOnly containsWildcards_lp As Boolean
         Private ReadOnly containsEscapedCharacters_lp As Boolean
         Private ReadOnly escapeCharacter_lp As Char
 
         Friend Sub New(originalString_p As String,
-                       asStringBuilderP As System.Text.StringBuilder,
+                       asStringBuilder_p As System.Text.StringBuilder,
                        containsWildcards_p As Boolean,
                        containsEscapedCharacters_p As Boolean,
                        escapeCharacter_p As Char
          )
             originalString_lp = originalString_p
-            asStringBuilderLp = asStringBuilderP
+            asStringBuilder_lp = asStringBuilder_p
             containsWildcards_lp = containsWildcards_p
             containsEscapedCharacters_lp = containsEscapedCharacters_p
             escapeCharacter_lp = escapeCharacter_p
@@ -41,14 +41,14 @@ Public Module JF_ToolsSql
 
         Public ReadOnly Property AsStringBuilder() As System.Text.StringBuilder
             Get
-                Return asStringBuilderLp
+                Return asStringBuilder_lp
             End Get
         End Property
 
         Public ReadOnly Property AsString() As String
             Get
                 If asString_lp Is Nothing Then
-                    asString_lp = If(asStringBuilderLp Is Nothing, String.Empty, asStringBuilderLp.ToString())
+                    asString_lp = If(asStringBuilder_lp Is Nothing, String.Empty, asStringBuilder_lp.ToString())
                 End If
                 Return asString_lp
             End Get
@@ -157,15 +157,15 @@ Public Module JF_ToolsSql
         Dim support_escapeCharacter_lp As Boolean = escapeCharacter_p IsNot Nothing
         Dim escapeCharacter_lp As Char = If(support_escapeCharacter_lp, CType(escapeCharacter_p, Char), Nothing)
         Dim containsEscapedCharacters_lp As Boolean = False
-        Dim containesWildcard_Lp As Boolean
+        Dim containsWildcard_lp As Boolean
         If SQL_String.Contains("*") Or SQL_String.Contains("?") _
                      Or SQL_String.Contains("[") Then
             Dim escapeCharacterFound As Boolean
             If support_escapeCharacter_lp Then
                 Dim sb3 As New System.Text.StringBuilder(SQL_String)
-                Dim sqlClean As String = sb3.Replace(escapeCharacter_lp & CType("*", String), "").Replace(
-                    escapeCharacter_lp & CType("?", String), "").Replace(
-                    escapeCharacter_lp & CType("[", String), "").ToString()
+                Dim sqlClean As String = sb3.Replace(escapeCharacter_lp & "*", "").Replace(
+                    escapeCharacter_lp & "?", "").Replace(
+                    escapeCharacter_lp & "[", "").ToString()
                 escapeCharacterFound = (sqlClean.Contains("*") Or sqlClean.Contains("?") Or sqlClean.Contains("["))
             Else
                 escapeCharacterFound = True
@@ -174,15 +174,15 @@ Public Module JF_ToolsSql
             If escapeCharacterFound Then
                 If support_escapeCharacter_lp Then
                     If SQL_String.Contains(escapeCharacter_lp) Then
-                        SQL_sb.Replace(escapeCharacter_lp & CType("*", String), "<ASTERIX>") _
-                            .Replace(escapeCharacter_lp & CType("?", String), "<QUESTIONMARK>") _
-                            .Replace(escapeCharacter_lp & CType("[", String), "<ESCAPED-SQUAREBRACE>") _
-                            .Replace(escapeCharacter_lp & CType("%", String), "<ESCAPED-PERCENT>") _
-                            .Replace(escapeCharacter_lp & CType("_", String), "<ESCAPED-UNDERSCORE>") _
-                            .Replace(escapeCharacter_lp & CType(escapeCharacter_lp, String), "<ESCAPED-ESCAPE>")
+                        SQL_sb.Replace(escapeCharacter_lp & "*", "<ASTERIX>") _
+                            .Replace(escapeCharacter_lp & "?", "<QUESTIONMARK>") _
+                            .Replace(escapeCharacter_lp & "[", "<ESCAPED-SQUAREBRACE>") _
+                            .Replace(escapeCharacter_lp & "%", "<ESCAPED-PERCENT>") _
+                            .Replace(escapeCharacter_lp & "_", "<ESCAPED-UNDERSCORE>") _
+                            .Replace(escapeCharacter_lp & escapeCharacter_lp, "<ESCAPED-ESCAPE>")
                     End If
                     Dim tmpStr As String = SQL_sb.ToString()
-                    SQL_sb.Replace(escapeCharacter_lp, escapeCharacter_lp & CType(escapeCharacter_lp, String))
+                    SQL_sb.Replace(escapeCharacter_lp, escapeCharacter_lp & escapeCharacter_lp)
                     SQL_sb.Replace("%", escapeCharacter_lp & "%").Replace("_", escapeCharacter_lp & "_")
                     containsEscapedCharacters_lp = (tmpStr <> SQL_sb.ToString() OrElse tmpStr.Contains("<ESCAPED-"))
                 End If
@@ -192,28 +192,28 @@ Public Module JF_ToolsSql
                         .Replace("<ESCAPED-SQUAREBRACE>", escapeCharacter_lp & "[") _
                         .Replace("<ESCAPED-PERCENT>", escapeCharacter_lp & "%") _
                         .Replace("<ESCAPED-UNDERSCORE>", escapeCharacter_lp & "_") _
-                        .Replace("<ESCAPED-ESCAPE>", escapeCharacter_lp & CType(escapeCharacter_lp, String))
+                        .Replace("<ESCAPED-ESCAPE>", escapeCharacter_lp & escapeCharacter_lp)
                 End If
 
-                containesWildcard_Lp = True
+                containsWildcard_lp = True
 
             Else
                 If support_escapeCharacter_lp Then
-                    SQL_sb.Replace(escapeCharacter_lp & CType("*", String), "*") _
-                    .Replace(escapeCharacter_lp & CType("?", String), "?") _
-                    .Replace(escapeCharacter_lp & CType("[", String), "[")
+                    SQL_sb.Replace(escapeCharacter_lp & "*", "*") _
+                    .Replace(escapeCharacter_lp & "?", "?") _
+                    .Replace(escapeCharacter_lp & "[", "[")
                 End If
-                containesWildcard_Lp = False
+                containsWildcard_lp = False
             End If
         Else
             If support_escapeCharacter_lp AndAlso SQL_String.Contains(escapeCharacter_lp) Then
-                SQL_sb.Replace(escapeCharacter_lp & CType("*", String), "*").Replace(escapeCharacter_lp & CType("?", String), "?").Replace(escapeCharacter_lp & CType("%", String), "%").Replace(escapeCharacter_lp & CType("_", String), "_").Replace(escapeCharacter_lp & CType("[", String), "[").Replace(escapeCharacter_lp & CType(escapeCharacter_lp, String), escapeCharacter_lp)
+                SQL_sb.Replace(escapeCharacter_lp & "*", "*").Replace(escapeCharacter_lp & "?", "?").Replace(escapeCharacter_lp & "%", "%").Replace(escapeCharacter_lp & "_", "_").Replace(escapeCharacter_lp & "[", "[").Replace(escapeCharacter_lp & escapeCharacter_lp, escapeCharacter_lp)
             End If
-            containesWildcard_Lp = False
+            containsWildcard_lp = False
         End If
         If escapeSingleQuotes_p Then SQL_sb.Replace("'", "''")
 
-        Return New Sql_WildcardConvert_Results(SQL_String, SQL_sb, containesWildcard_Lp, containsEscapedCharacters_lp, escapeCharacter_lp)
+        Return New Sql_WildcardConvert_Results(SQL_String, SQL_sb, containsWildcard_lp, containsEscapedCharacters_lp, escapeCharacter_lp)
     End Function
 
     Public Function DateTimeForSqlServer(ByVal DateTime_p As DateTime) As String

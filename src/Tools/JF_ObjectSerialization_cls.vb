@@ -118,8 +118,8 @@ Public Class JF_ObjectSerialization_cls
         ' The writer is not disposed, because disposing it would also close the returned stream.
         Dim sw As New IO.StreamWriter(XMLMemoryStream, encoding)
 
-        Dim FileContent_wo0x01 As String = orgFileStream_p.ReadToEnd
-        Dim FileContent = FileContent_wo0x01.Replace(ChrW(1), " "c)
+        Dim FileContent_org As String = orgFileStream_p.ReadToEnd
+        Dim FileContent = FileContent_org.Replace(ChrW(1), " "c)
 
         ' The references to the control characters 0x00-0x1F that XML does not allow, written in
         ' upper-case hex as the serializer writes them (i = 11 gives "&#xB;"), become blanks; tab,
@@ -197,8 +197,7 @@ Public Class JF_ObjectSerialization_cls
 		' Serialize leaves the position at the end, so without this seek ReadToEnd returns an
 		' empty string.
 		sr.BaseStream.Seek(0, IO.SeekOrigin.Begin)
-		Dim s As String = sr.ReadToEnd
-		Return s
+		Return sr.ReadToEnd
 
 	End Function
 

@@ -119,7 +119,7 @@ Public Class JF_Stopwatch_cls
     Public Function TimeDuraAsProzentAnteil_str(ByVal TimeSum_Ticks_p As Int64) As String
 	' "/" yields a Double, so a zero sum gives NaN or Infinity instead of an exception. For
 	' example, 2,000,000 of 8,000,000 ticks gives 0.25, shown as 25.00%.
-	Return JF_ToolsString.StringPadRight(Name, PrintInfoCol1With, "."c, ": ", "~"c) & String.Format("[{0,9:F4}(sec)/TT:{1:F3}(sec)] [{2,7:P2}]", StopWatch_Obj_lp.Elapsed.TotalSeconds, New TimeSpan(TimeSum_Ticks_p).TotalSeconds, CDbl(StopWatch_Obj_lp.Elapsed.Ticks / TimeSum_Ticks_p))
+	Return JF_ToolsString.StringPadRight(Name, PrintInfoCol1With, "."c, ": ", "~"c) & String.Format("[{0,9:F4}(sec)/TT:{1:F3}(sec)] [{2,7:P2}]", StopWatch_Obj_lp.Elapsed.TotalSeconds, New TimeSpan(TimeSum_Ticks_p).TotalSeconds, StopWatch_Obj_lp.Elapsed.Ticks / TimeSum_Ticks_p)
 
     End Function
 

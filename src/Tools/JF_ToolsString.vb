@@ -219,7 +219,7 @@ Namespace VALSALOR.Tools
       If POfParam.Trim.StartsWith("'") Then SignensLR_p = "'"c
       If SignensLR_p = " "c Then
         ' The blanks before the value are skipped, so "-p2 z" gives "z"; "-p2=z" gives "=z".
-        strValue = POfParam.TrimStart().Split(CChar(" "))(0)
+        strValue = POfParam.TrimStart().Split(" "c)(0)
       Else
         strValue = StringFindNextWordBetweenChar(POfParam, SignensLR_p, SignensLR_p)
       End If

@@ -28,15 +28,15 @@ Public MustInherit Class PropertyChangedNotifyingBase
     <AttributeUsage(AttributeTargets.Property, AllowMultiple:=False)>
     Public Class ResetAlsoAttribute : Inherits Attribute
 
-        Private ReadOnly _otherPropertyNames As String
+        Private ReadOnly _otherPropertyName As String
         Public ReadOnly Property PropertyName As String
             Get
-                Return _otherPropertyNames
+                Return _otherPropertyName
             End Get
         End Property
 
         Public Sub New(otherPropertyName As String)
-            Me._otherPropertyNames = otherPropertyName
+            Me._otherPropertyName = otherPropertyName
         End Sub
     End Class
 

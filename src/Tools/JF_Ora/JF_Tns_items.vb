@@ -126,8 +126,7 @@ Public Class TnsNamesOra_cls
     ''' <returns>True if item is found else false</returns>
     ''' <remarks></remarks>
     Public Function TnsItemCopy(ByVal TnsItem_Name_p As String, ByRef TnsItem_Obj_p As TnsItem_cls) As Boolean
-        Dim TnsItemCur_u = New TnsItem_cls
-        TnsItemCur_u = TnsItem(TnsItem_Name_p)
+        Dim TnsItemCur_u = TnsItem(TnsItem_Name_p)
         With TnsItem_Obj_p
             .RestetToDefaultValue()
             .TnsName = TnsItemCur_u.TnsName

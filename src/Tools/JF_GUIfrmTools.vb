@@ -44,10 +44,6 @@ Partial Public Class JF_GUIfrmTools
         End While
     End Function
 
-    ''' <summary>
-    ''' Height and Width build their registry names differently, and Width does not use
-    ''' Control_NameExtend_p.
-    ''' </summary>
     Public Sub ControlOrg_WidthHeight(ByVal LoadOrSave_p As LoadOrSave_Action, ByVal Control_p As Control, Optional ByVal Control_NameExtend_p As String = "")
 
         ControlOrg_Height(LoadOrSave_p, Control_p, Control_NameExtend_p)

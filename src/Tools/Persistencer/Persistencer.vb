@@ -75,8 +75,7 @@ Public MustInherit Class Persistencer(Of t)
                     End If
                     Select Case action
                         Case LoadSaveDefaultActions.Load
-                            Dim oVal As Object = Nothing
-                            oVal = JF_Tools.ObjectFromBytes(Of Object)(LoadValue(myValueName))
+                            Dim oVal As Object = JF_Tools.ObjectFromBytes(Of Object)(LoadValue(myValueName))
                             ' When no object comes back, the attribute's DefaultValue is used,
                             ' even if that is Nothing.
                             If oVal Is Nothing Then
@@ -90,8 +89,7 @@ Public MustInherit Class Persistencer(Of t)
                             End Try
 
                         Case LoadSaveDefaultActions.Save
-                            Dim oVal As Object = Nothing
-                            oVal = myPropInfo.GetValue(instance, Nothing)
+                            Dim oVal As Object = myPropInfo.GetValue(instance, Nothing)
                             SaveValue(myValueName, JF_Tools.ObjectToBytes(Of Object)(oVal))
 
                         Case LoadSaveDefaultActions.Defaults
@@ -140,7 +138,6 @@ End Class
 
 Public Class RegistryPersistencer(Of t)
 	Inherits Persistencer(Of t)
-    Private _persistenceURI As Uri = Nothing
     Private regKey As Microsoft.Win32.RegistryKey
 
     Public Sub ThrowNoUriException()

@@ -8,7 +8,7 @@ Public Class TimeScheduler_cls
     ''' ResetToDefaultValues can already use it.
     ''' </summary>
     Sub New(ByVal TimeScheduleDescripton_p As String)
-        MyBase.new()
+        MyBase.New()
         Me.TimeScheduleDescripton_p = TimeScheduleDescripton_p
         ' Standardwert = "1[2;T2011-10-14 00:36:46.000-2011-10-14 00:46:46.000;DA=2011-10-14-2011-11-07] [3;TP=2011-10-14 00:10:00;DA=2011-10-29] [5;TP=2011-10-14 00:30:00;DA=2011-10-29]"
         ' "1 [5;TS=14:50-15:07;DA=2011-10-14-2011-11-07] [3;TP=2011-10-14 00:10;DA=2011-10-29] [5;TP=2011-10-14 00:30;DA=2011-10-29]"

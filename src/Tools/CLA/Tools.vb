@@ -147,7 +147,7 @@ Public Class Tools
         ' This becomes True as soon as any argument matches a known parameter, and it is the
         ' return value. Every parameter property was already reset to its default by the call
         ' above.
-        Dim EnteredCLA_HasNoValue As Boolean
+        Dim KnownCLA_Entered As Boolean
         'ParseTrough_CLAs
         For i As Integer = 0 To CLAs_p.Count - 1
             ' Only arguments starting with "-" are names, so a value such as "-5" is read as a
@@ -157,7 +157,7 @@ Public Class Tools
                 If CLAProperty_Infos.ContainsKey( _
                     CLA_Name) Then 'PrüfenObn
                     'Param by propertyname
-                    EnteredCLA_HasNoValue = True
+                    KnownCLA_Entered = True
                     With CLAProperty_Infos.Item(CLA_Name)
                         'Behandeln von Property vom Type Boolean
                         If .PropertyInfo.PropertyType Is GetType(Boolean) Then
@@ -218,7 +218,7 @@ Public Class Tools
             End If
         Next
         'Rückgabe True zurückgeben wenn Parameter erfasset
-        Return EnteredCLA_HasNoValue
+        Return KnownCLA_Entered
     End Function
 
     ''' <summary>
